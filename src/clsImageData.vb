@@ -224,7 +224,7 @@ Public Class clsImageData
         End Set
     End Property
 
-    Default Public Property Items(ByVal nIndex As Integer) As clsImageSub
+    Default Public Property Item(ByVal nIndex As Integer) As clsImageSub
         Get
             ' An empty collection gives Nothing. A bad index on a non-empty one throws from the
             ' ArrayList.
@@ -241,7 +241,7 @@ Public Class clsImageData
         End Set
     End Property
 
-    Default Public Property Items(ByVal sName As String) As clsImageSub
+    Default Public Property Item(ByVal sName As String) As clsImageSub
         Get
             Dim clsImageData As clsImageSub
             For Each clsImageData In InnerList

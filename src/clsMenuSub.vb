@@ -31,10 +31,10 @@ Public Class clsMenuSub
   ''' </summary>
   Public Property MenuData(ByVal Index As Integer) As clsMenuOption.clsMenuOptionSub
     Get
-      Return m_cMenuSubData.Items(Index)
+      Return m_cMenuSubData.Item(Index)
     End Get
     Set(ByVal value As clsMenuOption.clsMenuOptionSub)
-      m_cMenuSubData.Items(Index) = value
+      m_cMenuSubData.Item(Index) = value
     End Set
   End Property
 
@@ -54,7 +54,7 @@ Public Class clsMenuSub
 
     End Sub
 
-    Default Public Property Items(ByVal Index As Integer) As clsMenuOptionSub
+    Default Public Property Item(ByVal Index As Integer) As clsMenuOptionSub
       Get
         Return DirectCast(Me.InnerList(Index), clsMenuOptionSub)
       End Get

@@ -96,7 +96,7 @@ Public Class clsThemeData
         End Set
     End Property
 
-    Default Public Property Items(ByVal nIndex As Integer) As clsThemeSub
+    Default Public Property Item(ByVal nIndex As Integer) As clsThemeSub
         Get
             If InnerList.Count = 0 Then
                 Return Nothing
@@ -111,7 +111,7 @@ Public Class clsThemeData
         End Set
     End Property
 
-    Default Public Property Items(ByVal sName As String) As clsThemeSub
+    Default Public Property Item(ByVal sName As String) As clsThemeSub
         Get
             Dim clsThemeSub As clsThemeSub
             For Each clsThemeSub In InnerList
