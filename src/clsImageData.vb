@@ -75,7 +75,7 @@ Public Class clsImageData
         Next
         
         clsImageSubData.FilePath = sFilePath
-        clsImageSubData.Bitmap = New Bitmap(sFilePath)
+        clsImageSubData.Bitmap = New Bitmap(Path.GetFullPath(sFilePath))
         ' Taken before the entry is added, so it equals the new position + 1. It matches the
         ' thumbnail slot because slot 0 is the default. With an empty list this is 1.
         clsImageSubData.ImgIndex = InnerList.Count + 1
@@ -108,8 +108,8 @@ Public Class clsImageData
         ' source file.
         Dim sResizedPNG As String = m_sImageFolder & "\" & Path.GetFileNameWithoutExtension(sFilePath) & ".png"
         If Not File.Exists(sResizedPNG) Then
-            Dim bmp As New Bitmap(sFilePath)
-            bmp.Save(sResizedPNG, System.Drawing.Imaging.ImageFormat.Png)
+            Dim bmp As New Bitmap(Path.GetFullPath(sFilePath))
+            bmp.Save(Path.GetFullPath(sResizedPNG), System.Drawing.Imaging.ImageFormat.Png)
             clsImageSubData.FilePath = sResizedPNG
         End If
 
@@ -336,11 +336,8 @@ Public Class clsImageSub
                 Exit Property
             End If
 
-            ' InStrRev is 1-based, so Substring starts right after the last backslash.
-            ' "\Themes\sky.jpg" gives "sky.jpg" and then "sky". The file name must contain a dot,
-            ' or the length becomes -1 and Substring throws.
-            Dim sName As String = FilePath.Substring(InStrRev(FilePath, "\"))
-            m_sName = sName.Substring(0, InStrRev(sName, ".") - 1)
+            ' "\Themes\sky.jpg" gives "sky".
+            m_sName = Path.GetFileNameWithoutExtension(FilePath)
         End Set
     End Property
 

@@ -715,7 +715,7 @@ Public Class clsMainProcess
                     bResized = ImageResize(clsImg.Bitmap, nWidth, nHeight)
                 End If
             End If
-            bResized.Save(sFile, Imaging.ImageFormat.Bmp)
+            bResized.Save(Path.GetFullPath(sFile), Imaging.ImageFormat.Bmp)
             cInvoke.ProgressValueInvoke(lpCtr)
             lpCtr = lpCtr + 1
             System.Windows.Forms.Application.DoEvents()

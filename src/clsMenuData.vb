@@ -166,9 +166,8 @@ Public Class clsMenuData
 
 
     fiFile = New FileInfo(FileName)
-    ' The name is the last folder of the path. For example, "\Themes\Blue" has its last "\" at
-    ' 1-based position 8, and Substring(8) is zero-based, so it returns "Blue" without the slash.
-    newItem.Name = fiFile.DirectoryName.Substring(InStrRev(fiFile.DirectoryName, "\"))
+    ' The name is the last folder of the path. For example, "\Themes\Blue" gives "Blue".
+    newItem.Name = Path.GetFileName(fiFile.DirectoryName)
 
 
     ' Only themes added after ListView is set appear in it. Earlier ones are not back-filled.
@@ -182,7 +181,7 @@ Public Class clsMenuData
         Try
           ' The new thumbnail is always the last image, so its index is Count - 1. This holds only
           ' if the ListView shows m_imgLargeThumb.
-          m_imgLargeThumb.Images.Add(CtrlThumb.getThumb(New Bitmap(strThumbFile), m_nWidthL, m_nHeightL))
+          m_imgLargeThumb.Images.Add(CtrlThumb.getThumb(New Bitmap(Path.GetFullPath(strThumbFile)), m_nWidthL, m_nHeightL))
           m_listMenu.Items(m_listMenu.Items.Count - 1).ImageIndex = m_imgLargeThumb.Images.Count - 1
         Catch ex As Exception
           ' On failure the item keeps no assigned image index. The theme is still added below.

@@ -1,0 +1,110 @@
+Imports System.Diagnostics
+Imports System.Threading
+Imports System.Xml
+Imports Ionic.Zip
+Imports Microsoft.Win32
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A phone stand-in made by stubs/setup-device.sh in a temp folder, with the registry keys that
+''' the program reads pointed at it. Disposing stops the stand-in shell and removes the folder.
+''' </summary>
+Friend Class Device
+    Implements IDisposable
+
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Public ReadOnly ShellPath As String = Path.Combine(Folder, "MobileShell")
+    Public ReadOnly SensePath As String = Path.Combine(Folder, "MobileSense")
+
+    Public Sub New()
+        Dim sDir As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(sDir, "stubs", "setup-device.sh"))
+            sDir = Path.GetDirectoryName(sDir.TrimEnd("/"c))
+        Loop
+        Run("bash", """" & Path.Combine(sDir, "stubs", "setup-device.sh") & """ """ & Folder & """")
+        Registry.LocalMachine.CreateSubKey("Software\Spb Software House 2\Spb Mobile Shell").SetValue("InstallDir", ShellPath)
+        Dim rKey As RegistryKey = Registry.LocalMachine.CreateSubKey("Software\Apps\milevio MobileSense")
+        rKey.SetValue("InstallDir", SensePath)
+        rKey.DeleteValue("Menu", False)
+    End Sub
+
+    Public Function Config(ByVal ParamArray asPart() As String) As String
+        Return Path.Combine(SensePath, "Config", Path.Combine(asPart))
+    End Function
+
+    Public Shared Sub Run(ByVal sFile As String, ByVal sArgs As String)
+        Dim oProcess As Process = Process.Start(New ProcessStartInfo(sFile, sArgs) With {.UseShellExecute = False})
+        oProcess.WaitForExit()
+        Assert.Equal(0, oProcess.ExitCode)
+    End Sub
+
+    ''' <summary>The PIDs of the processes named MobileShell.exe.</summary>
+    Public Shared Function ShellPids() As List(Of String)
+        Dim lst As New List(Of String)
+        For Each sDir As String In Directory.GetDirectories("/proc")
+            Try
+                If File.ReadAllText(Path.Combine(sDir, "comm")).Trim() = "MobileShell.exe" Then lst.Add(Path.GetFileName(sDir))
+            Catch ex As IOException
+            End Try
+        Next
+        Return lst
+    End Function
+
+    ''' <summary>The text of one file in the shell's layout archive.</summary>
+    Public Function Layout(ByVal sName As String) As String
+        Using zip As ZipFile = ZipFile.Read(Path.Combine(ShellPath, "qa_layouts.dat"))
+            zip.Password = "b0fm18zq"
+            Dim oStream As New MemoryStream
+            zip(sName).Extract(oStream)
+            Return Text.Encoding.UTF8.GetString(oStream.ToArray())
+        End Using
+    End Function
+
+    Public Function LayoutValue(ByVal sName As String, ByVal sXPath As String) As String
+        Dim xmlDoc As New XmlDocument
+        xmlDoc.LoadXml(Layout(sName).TrimStart(ChrW(&HFEFF)))
+        Return xmlDoc.SelectSingleNode(sXPath).Value
+    End Function
+
+    Public Function ZipNames(ByVal sFile As String) As List(Of String)
+        Using zip As ZipFile = ZipFile.Read(sFile)
+            Return zip.EntryFileNames.ToList()
+        End Using
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Run(Path.Combine(ShellPath, "MenuLauncher.exe"), "-stop")
+        Directory.Delete(Folder, True)
+    End Sub
+
+    ''' <summary>Lets the forms of this thread work until bDone holds, at most 30 seconds.</summary>
+    Public Shared Sub Pump(ByVal bDone As Func(Of Boolean))
+        Dim dtEnd As Date = Date.Now.AddSeconds(30)
+        Do Until bDone()
+            Assert.True(Date.Now < dtEnd, "timed out")
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Runs aAction; the first modal form it opens (a message box, frmSelect, an input box) is
+    ''' handed to aAnswer, which must close it.
+    ''' </summary>
+    Public Shared Sub Answering(ByVal aAnswer As Action(Of Form), ByVal aAction As Action)
+        Dim tmr As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 For Each frm As Form In Application.OpenForms
+                                     If frm.Modal Then
+                                         tmr.Stop()
+                                         aAnswer(frm)
+                                         Exit For
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+        aAction()
+        tmr.Stop()
+    End Sub
+End Class
