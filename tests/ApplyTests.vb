@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports Microsoft.Win32
 Imports SenseConfig
 
@@ -7,28 +6,15 @@ Public Class ApplyTests
     Private Const sRect As String = "/Layouts/Layout[@Name = '{0}']/General/Rect/@{1}"
     Private Const sMenuDialog As String = "/Layouts/Layers/Layer[@Name = 'Menu']/@Dialog"
 
-    ''' <summary>Shows frmMain and waits until its loading thread has finished.</summary>
-    Friend Shared Function OpenMain() As frmMain
-        Dim frm As New frmMain()
-        frm.Show()
-        Dim fiThread As FieldInfo = GetType(frmMain).GetField("bThread", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Device.Pump(Function() Not CBool(fiThread.GetValue(frm)))
-        Return frm
-    End Function
-
-    Private Shared Function Names(ByVal lst As ListView) As String()
-        Return lst.Items.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray()
-    End Function
-
     <Fact>
     Public Sub WindowStartLoadsEverythingAndSavesFirstSettings()
         Using dev As New Device()
-            Dim frm As frmMain = OpenMain()
+            Dim frm As frmMain = Device.OpenMain()
             Assert.Equal("MobileSense Config", frm.Text)
             Assert.Equal(45, frm.listPanel.Items.Count)
-            Assert.Equal({"Theme 1"}, Names(frm.listTheme))
-            Assert.Equal({"field", "sky"}, Names(frm.listImage).OrderBy(Function(s) s).ToArray())
-            Assert.Equal({"Sense Bar", "Spb Default"}, Names(frm.listMenu).OrderBy(Function(s) s).ToArray())
+            Assert.Equal({"Theme 1"}, Device.Names(frm.listTheme))
+            Assert.Equal({"field", "sky"}, Device.Names(frm.listImage).OrderBy(Function(s) s).ToArray())
+            Assert.Equal({"Sense Bar", "Spb Default"}, Device.Names(frm.listMenu).OrderBy(Function(s) s).ToArray())
             Assert.Single(frm.listMenu.CheckedItems)
             Assert.True(File.Exists(dev.Config("Settings.xml")))
             frm.Dispose()
@@ -49,6 +35,8 @@ Public Class ApplyTests
             Assert.Equal("280", dev.LayoutValue(sLock, String.Format(sRect, "320x240", "Width")))
             Assert.Equal("360", dev.LayoutValue(sLock, String.Format(sRect, "400x240", "Width")))
             Assert.Equal("$MobileSense.Menu.SenseBar.Main", dev.LayoutValue(sLock, sMenuDialog))
+            ' CallLog.xml has no row in Sense Bar's data.xml: it falls back to its MenuDef.
+            Assert.Equal("MenuBarContacts", dev.LayoutValue("CallLog.xml", sMenuDialog))
             Assert.Equal({"/", "field.bmp", "index.xml"}, dev.ZipNames(Path.Combine(dev.SensePath, "mobilesense_backgrounds.zip")).OrderBy(Function(s) s).ToArray())
             Assert.Equal("Sense Bar", Registry.LocalMachine.OpenSubKey("Software\Apps\milevio MobileSense").GetValue("Menu"))
             Assert.True(File.Exists(Path.Combine(dev.SensePath, "va_bkg_now.dat")))
@@ -77,15 +65,21 @@ Public Class ApplyTests
             Device.Run(Path.Combine(dev.ShellPath, "MenuLauncher.exe"), "")
             Device.Pump(Function() Device.ShellPids().Count = 1)
             Dim sOldPid As String = Device.ShellPids()(0)
-            Dim frm As frmMain = OpenMain()
-            frm.listMenu.Items.Cast(Of ListViewItem).First(Function(item) item.Text = "Sense Bar").Checked = True
+            Dim frm As frmMain = Device.OpenMain()
+            Device.Item(frm.listMenu, "Sense Bar").Checked = True
 
             Device.Answering(Sub(box) box.DialogResult = DialogResult.Yes, AddressOf frm.mnuApply.PerformClick)
 
             Assert.Equal("$MobileSense.Menu.SenseBar.Programs", dev.LayoutValue("Launcher.xml", sMenuDialog))
             Assert.Equal("Sense Bar", Registry.LocalMachine.OpenSubKey("Software\Apps\milevio MobileSense").GetValue("Menu"))
             Device.Pump(Function() Device.ShellPids().Count = 1 AndAlso Device.ShellPids()(0) <> sOldPid)
-            frm.Dispose()
+
+            ' Closing saves the settings and removes the temporary folder the apply left.
+            Assert.True(Directory.Exists(dev.Config("Temp")))
+            File.Delete(dev.Config("Settings.xml"))
+            frm.Close()
+            Assert.True(File.Exists(dev.Config("Settings.xml")))
+            Assert.False(Directory.Exists(dev.Config("Temp")))
         End Using
     End Sub
 End Class

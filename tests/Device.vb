@@ -1,8 +1,10 @@
 Imports System.Diagnostics
+Imports System.Reflection
 Imports System.Threading
 Imports System.Xml
 Imports Ionic.Zip
 Imports Microsoft.Win32
+Imports SenseConfig
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -38,6 +40,23 @@ Friend Class Device
         oProcess.WaitForExit()
         Assert.Equal(0, oProcess.ExitCode)
     End Sub
+
+    ''' <summary>Shows frmMain and waits until its loading thread has finished.</summary>
+    Public Shared Function OpenMain() As frmMain
+        Dim frm As New frmMain()
+        frm.Show()
+        Dim fiThread As FieldInfo = GetType(frmMain).GetField("bThread", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Pump(Function() Not CBool(fiThread.GetValue(frm)))
+        Return frm
+    End Function
+
+    Public Shared Function Names(ByVal lst As ListView) As String()
+        Return lst.Items.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray()
+    End Function
+
+    Public Shared Function Item(ByVal lst As ListView, ByVal sText As String) As ListViewItem
+        Return lst.Items.Cast(Of ListViewItem).First(Function(i) i.Text = sText)
+    End Function
 
     ''' <summary>The PIDs of the processes named MobileShell.exe.</summary>
     Public Shared Function ShellPids() As List(Of String)
@@ -89,22 +108,51 @@ Friend Class Device
     End Sub
 
     ''' <summary>
-    ''' Runs aAction; the first modal form it opens (a message box, frmSelect, an input box) is
-    ''' handed to aAnswer, which must close it.
+    ''' Runs aAction; the modal forms it opens (a message box, frmSelect, an input box) are handed
+    ''' in turn to aAnswer and then to aThen, each of which must close its form.
     ''' </summary>
-    Public Shared Sub Answering(ByVal aAnswer As Action(Of Form), ByVal aAction As Action)
+    Public Shared Sub Answering(ByVal aAnswer As Action(Of Form), ByVal aAction As Action, ByVal ParamArray aThen() As Action(Of Form))
+        Dim qAnswers As New Queue(Of Action(Of Form))({aAnswer}.Concat(aThen))
+        Dim lstDone As New List(Of Form), exFailed As Exception = Nothing
         Dim tmr As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler tmr.Tick, Sub()
-                                 For Each frm As Form In Application.OpenForms
-                                     If frm.Modal Then
-                                         tmr.Stop()
-                                         aAnswer(frm)
-                                         Exit For
-                                     End If
-                                 Next
+                                 Dim frm As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso f.Visible AndAlso Not lstDone.Contains(f))
+                                 If frm Is Nothing OrElse qAnswers.Count = 0 Then Exit Sub
+                                 lstDone.Add(frm)
+                                 ' Xvfb has no window manager to activate the dialog, which frmSelect fills on
+                                 ' activation: do what one would.
+                                 If Form.ActiveForm IsNot frm Then GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {EventArgs.Empty})
+                                 Try
+                                     qAnswers.Dequeue()(frm)
+                                 Catch ex As Exception
+                                     ' Closed, so that a failed answer fails the test instead of hanging it.
+                                     exFailed = ex
+                                     frm.Close()
+                                 End Try
                              End Sub
         tmr.Start()
         aAction()
         tmr.Stop()
+        If exFailed IsNot Nothing Then Throw New Exception("answer failed", exFailed)
+        Assert.Empty(qAnswers)
     End Sub
+
+    ''' <summary>An answer that types sText into the form's text field and presses sButton.</summary>
+    Public Shared Function Typing(ByVal sText As String, ByVal sButton As String) As Action(Of Form)
+        Return Sub(frm)
+                   frm.Controls.Cast(Of Control).First(Function(c) TypeOf c Is TextBox OrElse (TypeOf c Is ComboBox AndAlso DirectCast(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown)).Text = sText
+                   frm.Controls.OfType(Of Button).First(Function(b) b.Text = sButton).PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>An answer for frmSelect that checks the item named sName and presses Select.</summary>
+    Public Shared Function Choosing(ByVal sName As String) As Action(Of Form)
+        Return Sub(frm)
+                   Dim frmSel As frmSelect = DirectCast(frm, frmSelect)
+                   frmSel.listSelection.Items.Cast(Of ListViewItem).First(Function(item) item.Text = sName).Checked = True
+                   frmSel.mnuMainOk.PerformClick()
+               End Sub
+    End Function
+
+    Public Shared ReadOnly Yes As Action(Of Form) = Sub(frm) frm.DialogResult = DialogResult.Yes
 End Class
