@@ -251,13 +251,14 @@ Public Class frmMain
         frmSel.Mode = frmSelect.SelectType.Image
 
         If CType(sender, MenuItem).Equals(mnuThemeSetPortImage) Then
-            ' Theme list positions must match cThemeData indexes.
+            ' Theme list positions must match cThemeData indexes. An image's list position is its
+            ' ImgIndex - 1, since thumbnail slot 0 is the default image.
             If cThemeData(listTheme.FocusedItem.Index).PortImage IsNot Nothing Then
-                frmSel.Selected = cThemeData(listTheme.FocusedItem.Index).PortImage.ImgIndex
+                frmSel.Selected = cThemeData(listTheme.FocusedItem.Index).PortImage.ImgIndex - 1
             End If
         Else
             If cThemeData(listTheme.FocusedItem.Index).LandImage IsNot Nothing Then
-                frmSel.Selected = cThemeData(listTheme.FocusedItem.Index).LandImage.ImgIndex
+                frmSel.Selected = cThemeData(listTheme.FocusedItem.Index).LandImage.ImgIndex - 1
             End If
         End If
 

@@ -9,13 +9,14 @@ Public Class ApplyTests
     <Fact>
     Public Sub WindowStartLoadsEverythingAndSavesFirstSettings()
         Using dev As New Device()
+            Registry.LocalMachine.OpenSubKey("Software\Apps\milevio MobileSense", True).SetValue("Menu", "Sense Bar")
             Dim frm As frmMain = Device.OpenMain()
             Assert.Equal("MobileSense Config", frm.Text)
             Assert.Equal(45, frm.listPanel.Items.Count)
             Assert.Equal({"Theme 1"}, Device.Names(frm.listTheme))
             Assert.Equal({"field", "sky"}, Device.Names(frm.listImage).OrderBy(Function(s) s).ToArray())
             Assert.Equal({"Sense Bar", "Spb Default"}, Device.Names(frm.listMenu).OrderBy(Function(s) s).ToArray())
-            Assert.Single(frm.listMenu.CheckedItems)
+            Assert.Equal("Sense Bar", Assert.Single(frm.listMenu.CheckedItems.Cast(Of ListViewItem)).Text)
             Assert.True(File.Exists(dev.Config("Settings.xml")))
             frm.Dispose()
         End Using

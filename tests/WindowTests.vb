@@ -204,8 +204,11 @@ Public Class WindowTests
             frm.tabMain.SelectedIndex = 1
             frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Theme 1")
             Dim asChecked() As String = Nothing
+            Dim sCurrent As String = frm.listImage.Items(0).Text
             Device.Answering(Sub(box)
                                  Dim frmSel As frmSelect = DirectCast(box, frmSelect)
+                                 ' It opens with the theme's current image checked.
+                                 Assert.Equal({sCurrent}, frmSel.listSelection.CheckedItems.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray())
                                  Assert.Equal(Device.Item(frm.listImage, "sky").ImageIndex, Device.Item(frmSel.listSelection, "sky").ImageIndex)
                                  Device.Item(frmSel.listSelection, "sky").Checked = True
                                  Device.Item(frmSel.listSelection, "field").Checked = True
