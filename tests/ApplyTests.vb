@@ -78,7 +78,7 @@ Public Class ApplyTests
             ' Closing saves the settings and removes the temporary folder the apply left.
             Assert.True(Directory.Exists(dev.Config("Temp")))
             File.Delete(dev.Config("Settings.xml"))
-            frm.Close()
+            frm.mnuQuit.PerformClick()
             Assert.True(File.Exists(dev.Config("Settings.xml")))
             Assert.False(Directory.Exists(dev.Config("Temp")))
         End Using
