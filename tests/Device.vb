@@ -50,8 +50,9 @@ Friend Class Device
         Return frm
     End Function
 
-    Public Shared Function Names(ByVal lst As ListView) As String()
-        Return lst.Items.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray()
+    ''' <summary>The texts of a list's Items or CheckedItems.</summary>
+    Public Shared Function Names(ByVal oItems As IEnumerable) As String()
+        Return oItems.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray()
     End Function
 
     Public Shared Function Item(ByVal lst As ListView, ByVal sText As String) As ListViewItem

@@ -39,7 +39,7 @@ Public Class WindowTests
             frm.listImage.FocusedItem = Device.Item(frm.listImage, "field")
             frm.mnuImageDel.PerformClick()
             Assert.False(File.Exists(dev.Config("Images", "field.png")))
-            Assert.Equal({"pic", "sea"}, Device.Names(frm.listImage).OrderBy(Function(s) s).ToArray())
+            Assert.Equal({"pic", "sea"}, Device.Names(frm.listImage.Items).OrderBy(Function(s) s).ToArray())
             Assert.Equal({1, 2}, frm.listImage.Items.Cast(Of ListViewItem).Select(Function(item) item.ImageIndex).ToArray())
             Assert.Equal(3, frm.listImage.LargeImageList.Images.Count)
 
@@ -48,7 +48,7 @@ Public Class WindowTests
             frm.mnuImageDel.PerformClick()
             frm.listImage.FocusedItem = Device.Item(frm.listImage, "sea")
             Device.Answering(OK, AddressOf frm.mnuImageDel.PerformClick)
-            Assert.Equal({"sea"}, Device.Names(frm.listImage))
+            Assert.Equal({"sea"}, Device.Names(frm.listImage.Items))
             Assert.True(File.Exists(dev.Config("Images", "sea.png")))
             frm.Dispose()
         End Using
@@ -62,7 +62,7 @@ Public Class WindowTests
             ' The last theme is refused.
             frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Theme 1")
             Device.Answering(OK, AddressOf frm.mnuThemeDel.PerformClick)
-            Assert.Equal({"Theme 1"}, Device.Names(frm.listTheme))
+            Assert.Equal({"Theme 1"}, Device.Names(frm.listTheme.Items))
 
             Device.Answering(Device.Typing("Night", "OK"), AddressOf frm.mnuThemeAdd.PerformClick)
             Device.Answering(Device.Typing("Spare", "OK"), AddressOf frm.mnuThemeAdd.PerformClick)
@@ -74,7 +74,7 @@ Public Class WindowTests
             Device.Answering(Device.Choosing("field"), AddressOf frm.mnuThemeSetLandImage.PerformClick)
             frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Spare")
             frm.mnuThemeDel.PerformClick()
-            Assert.Equal({"Theme 1", "Day"}, Device.Names(frm.listTheme))
+            Assert.Equal({"Theme 1", "Day"}, Device.Names(frm.listTheme.Items))
 
             ' The Panel tab shows the panels' theme images anew when it is shown.
             For Each sImage As String In {"sky", "field"}
@@ -159,7 +159,7 @@ Public Class WindowTests
             frm2.tabMain.SelectedIndex = 0
             Assert.Equal(Device.Item(frm2.listImage, "sky").ImageIndex, Device.Item(frm2.listPanel, "About").ImageIndex)
             Assert.Equal(0, Device.Item(frm2.listPanel, "Calendar").ImageIndex)
-            Assert.Equal({"Theme 1", "Night"}, Device.Names(frm2.listTheme))
+            Assert.Equal({"Theme 1", "Night"}, Device.Names(frm2.listTheme.Items))
             frm2.Dispose()
         End Using
     End Sub
@@ -170,9 +170,9 @@ Public Class WindowTests
             Dim frm As frmMain = Device.OpenMain()
             frm.tabMain.SelectedIndex = 3
             Device.Item(frm.listMenu, "Sense Bar").Checked = True
-            Assert.Equal({"Sense Bar"}, frm.listMenu.CheckedItems.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray())
+            Assert.Equal({"Sense Bar"}, Device.Names(frm.listMenu.CheckedItems))
             Device.Item(frm.listMenu, "Spb Default").Checked = True
-            Assert.Equal({"Spb Default"}, frm.listMenu.CheckedItems.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray())
+            Assert.Equal({"Spb Default"}, Device.Names(frm.listMenu.CheckedItems))
             frm.Dispose()
         End Using
     End Sub
@@ -208,11 +208,11 @@ Public Class WindowTests
             Device.Answering(Sub(box)
                                  Dim frmSel As frmSelect = DirectCast(box, frmSelect)
                                  ' It opens with the theme's current image checked.
-                                 Assert.Equal({sCurrent}, frmSel.listSelection.CheckedItems.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray())
+                                 Assert.Equal({sCurrent}, Device.Names(frmSel.listSelection.CheckedItems))
                                  Assert.Equal(Device.Item(frm.listImage, "sky").ImageIndex, Device.Item(frmSel.listSelection, "sky").ImageIndex)
                                  Device.Item(frmSel.listSelection, "sky").Checked = True
                                  Device.Item(frmSel.listSelection, "field").Checked = True
-                                 asChecked = frmSel.listSelection.CheckedItems.Cast(Of ListViewItem).Select(Function(item) item.Text).ToArray()
+                                 asChecked = Device.Names(frmSel.listSelection.CheckedItems)
                                  frmSel.mnuMainOk.PerformClick()
                              End Sub, AddressOf frm.mnuThemeSetLandImage.PerformClick)
             Assert.Equal({"field"}, asChecked)
