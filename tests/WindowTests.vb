@@ -21,7 +21,12 @@ Public Class WindowTests
             Dim frm As frmMain = Device.OpenMain()
             frm.tabMain.SelectedIndex = 2
 
-            Device.Answering(Device.Typing(sOutside, "Open"), AddressOf frm.mnuImageAdd.PerformClick)
+            ' Into the folder first, then the file: Mono's dialog stops on a message box when the folder
+            ' it remembers from an earlier run (~/.mono/mwf_config) is gone.
+            Device.Answering(Sub(box)
+                                 Device.Typing(dev.Folder, "Open")(box)
+                                 Device.Typing("pic.jpg", "Open")(box)
+                             End Sub, AddressOf frm.mnuImageAdd.PerformClick)
             Assert.True(File.Exists(dev.Config("Images", "pic.png")))
             ' Slot 0 of the thumbnails is the default image, so the third image shows slot 3.
             Assert.Equal(3, Device.Item(frm.listImage, "pic").ImageIndex)
