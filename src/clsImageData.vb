@@ -253,10 +253,9 @@ Public Class clsImageData
             Return Nothing
         End Get
         Set(ByVal Value As clsImageSub)
-            Dim clsImageData As clsImageSub
-            For Each clsImageData In InnerList
-                If clsImageData.Name = sName Then
-                    clsImageData = Value
+            For nIndex As Integer = 0 To InnerList.Count - 1
+                If CType(InnerList.Item(nIndex), clsImageSub).Name = sName Then
+                    InnerList.Item(nIndex) = Value
                 End If
             Next
         End Set

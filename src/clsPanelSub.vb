@@ -120,9 +120,9 @@ Public Class clsPanelData
             Return Nothing
         End Get
         Set(ByVal value As clsPanelSub)
-            For Each item As clsPanelSub In Me.InnerList
-                If item.Name = sName Then
-                    item = value
+            For nIndex As Integer = 0 To Me.InnerList.Count - 1
+                If CType(Me.InnerList.Item(nIndex), clsPanelSub).Name = sName Then
+                    Me.InnerList.Item(nIndex) = value
                 End If
             Next
         End Set

@@ -122,10 +122,9 @@ Public Class clsThemeData
             Return Nothing
         End Get
         Set(ByVal Value As clsThemeSub)
-            Dim clsThemeSub As clsThemeSub
-            For Each clsThemeSub In InnerList
-                If clsThemeSub.Name = sName Then
-                    clsThemeSub = Value
+            For nIndex As Integer = 0 To InnerList.Count - 1
+                If CType(InnerList.Item(nIndex), clsThemeSub).Name = sName Then
+                    InnerList.Item(nIndex) = Value
                 End If
             Next
         End Set
