@@ -1185,7 +1185,7 @@ Public Class clsMainProcess
                     bChecked = True
                 End If
             Next
-            If bChecked = False Then
+            If bChecked = False And m_cMenuData.ListView.Items.Count > 0 Then
                 m_cMenuData.ListView.Items(0).Checked = True
             End If
         End If

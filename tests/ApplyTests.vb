@@ -19,6 +19,14 @@ Public Class ApplyTests
             Assert.Equal("Sense Bar", Assert.Single(frm.listMenu.CheckedItems.Cast(Of ListViewItem)).Text)
             Assert.True(File.Exists(dev.Config("Settings.xml")))
             frm.Dispose()
+
+            ' A Menus folder without any data.xml gives an empty Menu tab.
+            For Each sMenu As String In {"Spb Default", "Sense Bar"}
+                File.Delete(dev.Config("Menus", sMenu, "data.xml"))
+            Next
+            frm = Device.OpenMain()
+            Assert.Empty(frm.listMenu.Items)
+            frm.Dispose()
         End Using
     End Sub
 
