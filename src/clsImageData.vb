@@ -162,9 +162,10 @@ Public Class clsImageData
         Dim sResizedPNG As String
 
         sResizedPNG = CType(InnerList.Item(Index), clsImageSub).FilePath
-        ' The file is deleted only while a ListView is attached.
+        ' The file is deleted only while a ListView is attached, and only from the image folder: an
+        ' image added beside a PNG of its name keeps pointing at the user's own file.
         If Not m_listImage Is Nothing Then
-            If File.Exists(sResizedPNG) Then
+            If File.Exists(sResizedPNG) And Path.GetDirectoryName(Path.GetFullPath(sResizedPNG)) = Path.GetFullPath(m_sImageFolder) Then
                 File.Delete(CType(InnerList.Item(Index), clsImageSub).FilePath)
             End If
         End If

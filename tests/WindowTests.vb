@@ -23,10 +23,11 @@ Public Class WindowTests
 
             ' Into the folder first, then the file: Mono's dialog stops on a message box when the folder
             ' it remembers from an earlier run (~/.mono/mwf_config) is gone.
-            Device.Answering(Sub(box)
-                                 Device.Typing(dev.Folder, "Open")(box)
-                                 Device.Typing("pic.jpg", "Open")(box)
-                             End Sub, AddressOf frm.mnuImageAdd.PerformClick)
+            Dim AddImage As Action(Of String) = Sub(sFile) Device.Answering(Sub(box)
+                                                                                Device.Typing(dev.Folder, "Open")(box)
+                                                                                Device.Typing(sFile, "Open")(box)
+                                                                            End Sub, AddressOf frm.mnuImageAdd.PerformClick)
+            AddImage("pic.jpg")
             Assert.True(File.Exists(dev.Config("Images", "pic.png")))
             ' Slot 0 of the thumbnails is the default image, so the third image shows slot 3.
             Assert.Equal(3, Device.Item(frm.listImage, "pic").ImageIndex)
@@ -54,6 +55,16 @@ Public Class WindowTests
             frm.listImage.FocusedItem = Device.Item(frm.listImage, "sea")
             Device.Answering(OK, AddressOf frm.mnuImageDel.PerformClick)
             Assert.Equal({"sea"}, Device.Names(frm.listImage.Items))
+            Assert.True(File.Exists(dev.Config("Images", "sea.png")))
+
+            ' An image whose PNG name the folder holds already keeps the user's file: deleting it
+            ' leaves that file and the folder's PNG.
+            Dim sOwn As String = Path.Combine(dev.Folder, "sea.jpg")
+            File.Copy(sOutside, sOwn)
+            AddImage("sea.jpg")
+            frm.listImage.FocusedItem = frm.listImage.Items(1)
+            frm.mnuImageDel.PerformClick()
+            Assert.True(File.Exists(sOwn))
             Assert.True(File.Exists(dev.Config("Images", "sea.png")))
             frm.Dispose()
         End Using
