@@ -12,7 +12,8 @@ Public Class clsThemeData
     Private m_listTheme As ListView
 
     ''' <summary>
-    ''' Duplicate names (case-sensitive) return Nothing. No list row is added.
+    ''' Duplicate names (case-sensitive) return Nothing. An attached list gets the theme's row, so
+    ''' that its rows stay in step with the themes.
     ''' </summary>
     Public Function Add(ByVal Value As clsThemeSub) As clsThemeSub
         For Each clsTheme As clsThemeSub In InnerList
@@ -22,6 +23,14 @@ Public Class clsThemeData
         Next
 
         InnerList.Add(Value)
+        If Not Me.m_listTheme Is Nothing Then
+            Dim objItem As New ListViewItem(Value.Name, If(Value.PortImage Is Nothing, -1, Value.PortImage.ImgIndex))
+            If m_listTheme.InvokeRequired Then
+                m_listTheme.Invoke(New clsInvoke.ApplyDelegate(AddressOf AddList), New Object() {objItem})
+            Else
+                AddList(objItem)
+            End If
+        End If
         Return Value
     End Function
 
@@ -52,12 +61,12 @@ Public Class clsThemeData
                 ' icon is left unset.
                 If Not cImagePort Is Nothing Then
                     m_listTheme.Invoke(New clsInvoke.ApplyDelegate2(AddressOf ApplyImageIndex), _
-                                           New Object() {InnerList.Count - 1, cImagePort.ImgIndex})
+                                           New Object() {m_listTheme.Items.Count - 1, cImagePort.ImgIndex})
                 End If
             Else
                 m_listTheme.Items.Add(New ListViewItem(clsThemeSub.Name))
                 If Not cImagePort Is Nothing Then
-                    m_listTheme.Items(InnerList.Count - 1).ImageIndex = cImagePort.ImgIndex
+                    m_listTheme.Items(m_listTheme.Items.Count - 1).ImageIndex = cImagePort.ImgIndex
                 End If
             End If
         End If

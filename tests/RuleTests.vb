@@ -45,6 +45,25 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ThemeRowsGetTheirOwnIconAndAreRemovedWithTheirTheme()
+        Dim cImage As New clsImageSub With {.ImgIndex = 2}
+        ' A theme added before the list is attached has no row: the next theme's icon goes on its own row.
+        Dim cTheme As New clsThemeData, lst As New ListView
+        cTheme.Add("A", Nothing, Nothing)
+        cTheme.ListView = lst
+        cTheme.Add("B", cImage, cImage)
+        Assert.Equal(2, Device.Item(lst, "B").ImageIndex)
+
+        ' A theme added as an object gets its row too, so removing it removes that row.
+        cTheme = New clsThemeData With {.ListView = New ListView}
+        cTheme.Add(New clsThemeSub With {.Name = "A", .PortImage = cImage})
+        cTheme.Add("B", cImage, Nothing)
+        cTheme.Remove(0)
+        Assert.Equal({"B"}, Device.Names(cTheme.ListView.Items))
+        Assert.Equal(2, cTheme.ListView.Items(0).ImageIndex)
+    End Sub
+
+    <Fact>
     Public Sub LoadingAMissingSettingsFileLeavesTheCollectionsAsTheyAre()
         Dim cTheme As New clsThemeData, cPanel As New clsPanelData
         cTheme.Add("Theme 1", Nothing, Nothing)
