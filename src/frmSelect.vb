@@ -195,6 +195,8 @@ Partial Public Class frmSelect
 
     Private Sub listSelection_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles listSelection.ItemCheck
         Dim liCurrent As ListViewItem
+        ' The checked item is remembered, so a list filled anew on reactivation keeps it.
+        If e.NewValue = CheckState.Checked Then m_nSelected = e.Index
         For Each liCurrent In listSelection.Items
             ' Unchecking every other item keeps at most one checked, so the check boxes act as a
             ' single choice.

@@ -219,8 +219,8 @@ Public Class WindowTests
             Dim frm As frmMain = Device.OpenMain()
             frm.tabMain.SelectedIndex = 1
             frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Theme 1")
-            Dim asChecked() As String = Nothing
-            Dim sCurrent As String = frm.listImage.Items(0).Text
+            Dim asChecked() As String = Nothing, asReturned() As String = Nothing
+            Dim sCurrent As String = frm.listImage.Items(0).Text, sOther As String = frm.listImage.Items(1).Text
             Device.Answering(Sub(box)
                                  Dim frmSel As frmSelect = DirectCast(box, frmSelect)
                                  ' It opens with the theme's current image checked.
@@ -229,9 +229,14 @@ Public Class WindowTests
                                  Device.Item(frmSel.listSelection, "sky").Checked = True
                                  Device.Item(frmSel.listSelection, "field").Checked = True
                                  asChecked = Device.Names(frmSel.listSelection.CheckedItems)
+                                 ' Another window and back: the list is filled anew, with the user's check.
+                                 Device.Item(frmSel.listSelection, sOther).Checked = True
+                                 GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmSel, {EventArgs.Empty})
+                                 asReturned = Device.Names(frmSel.listSelection.CheckedItems)
                                  frmSel.mnuMainOk.PerformClick()
                              End Sub, AddressOf frm.mnuThemeSetLandImage.PerformClick)
             Assert.Equal({"field"}, asChecked)
+            Assert.Equal({sOther}, asReturned)
 
             Device.Answering(Sub(box)
                                  Dim frmSel As frmSelect = DirectCast(box, frmSelect)
@@ -239,7 +244,7 @@ Public Class WindowTests
                                  frmSel.mnuMainCancel.PerformClick()
                              End Sub, AddressOf frm.mnuThemeSetLandImage.PerformClick)
             frm.Close()
-            Assert.Equal("field", Setting(dev, "/Settings/Themes/Theme[@Name = 'Theme 1']/@LandImage"))
+            Assert.Equal(sOther, Setting(dev, "/Settings/Themes/Theme[@Name = 'Theme 1']/@LandImage"))
         End Using
     End Sub
 
