@@ -192,10 +192,11 @@ Public Class clsMainProcess
 
             For Each sTempImg In asImage
                 sExt = Path.GetExtension(sTempImg).ToLower
-                sExt = sExt.Substring(1, sExt.Length - 1)
+                sExt = Mid(sExt, 2)
                 For Each sImageArray In asImageArray
                     If sExt.ToLower = sImageArray.ToLower Then
                         m_cImageData.Add(sTempImg)
+                        Exit For
                     End If
                 Next
                 cInvoke.ProgressValueInvoke(lpCtr)
