@@ -230,7 +230,7 @@ Public Class clsMainProcess
         Dim lpCtr As Integer
 
         If Not objSrcDir.Exists Then Exit Sub
-        If sDestFolder.Substring(1) <> "\" Then
+        If Right(sDestFolder, 1) <> "\" Then
             sDestFolder = sDestFolder & "\"
         End If
 
