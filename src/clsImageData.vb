@@ -24,7 +24,8 @@ Public Class clsImageData
         ' so the thumbnail size does not change when the device rotates.
         Dim nW As Integer = Screen.PrimaryScreen.Bounds.Width
         Dim nH As Integer = Screen.PrimaryScreen.Bounds.Height
-        Dim bmp As New Bitmap(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("SenseConfig.def.png"))
+        Dim stmDef As Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("SenseConfig.def.png")
+        Dim bmp As New Bitmap(stmDef)
         If nW > nH Then
             nW = Screen.PrimaryScreen.Bounds.Height
             nH = Screen.PrimaryScreen.Bounds.Width
@@ -44,6 +45,8 @@ Public Class clsImageData
             m_imgSmallThumb.Images.Add(getThumb(bmp, 32, 32))
             m_imgLargeThumb.Images.Add(getThumb(bmp, 128, 128))
         End If
+        bmp.Dispose()
+        stmDef.Dispose()
     End Sub
 
     ''' <summary>
@@ -301,6 +304,7 @@ Public Class clsImageData
         New Rectangle(rX, rY, rW, rH), _
         New Rectangle(0, 0, W, H), _
         GraphicsUnit.Pixel)
+        graphic_area.Dispose()
 
         Return Preview
     End Function

@@ -742,6 +742,7 @@ Public Class clsMainProcess
                       New Rectangle(0, 0, bmpSource.Width, _
                       bmpSource.Height), _
                       GraphicsUnit.Pixel)
+        g.Dispose()
         Return bmpTarget
     End Function
 
