@@ -1254,7 +1254,9 @@ Public Class clsMainProcess
         rkeySoftware = Registry.LocalMachine.OpenSubKey("Software\Apps\milevio MobileSense", True)
 
         If Not rkeySoftware Is Nothing Then
-            rkeySoftware.SetValue("Menu", sMenu)
+            Using rkeySoftware
+                rkeySoftware.SetValue("Menu", sMenu)
+            End Using
         End If
     End Sub
 
@@ -1268,7 +1270,9 @@ Public Class clsMainProcess
         rkeySoftware = Registry.LocalMachine.OpenSubKey("Software\Apps\milevio MobileSense")
 
         If Not rkeySoftware Is Nothing Then
-            Return rkeySoftware.GetValue("Menu")
+            Using rkeySoftware
+                Return rkeySoftware.GetValue("Menu")
+            End Using
         End If
 
         Return Nothing
@@ -1280,7 +1284,9 @@ Public Class clsMainProcess
         rkeySoftware = Registry.LocalMachine.OpenSubKey("Software\Apps\milevio MobileSense", True)
 
         If Not rkeySoftware Is Nothing Then
-            rkeySoftware.SetValue("StatusWidget", sStatus)
+            Using rkeySoftware
+                rkeySoftware.SetValue("StatusWidget", sStatus)
+            End Using
         End If
     End Sub
 
@@ -1290,7 +1296,9 @@ Public Class clsMainProcess
         rkeySoftware = Registry.LocalMachine.OpenSubKey("Software\Apps\milevio MobileSense")
 
         If Not rkeySoftware Is Nothing Then
-            Return rkeySoftware.GetValue("StatusWidget")
+            Using rkeySoftware
+                Return rkeySoftware.GetValue("StatusWidget")
+            End Using
         End If
 
         Return Nothing

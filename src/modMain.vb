@@ -101,8 +101,10 @@ Module modMain
         If Not rkey Is Nothing Then
 
             ' A missing InstallDir value gives Nothing, as a missing key does.
-            Dim sPath As String = CStr(rkey.GetValue("InstallDir", Nothing))
-            Return sPath
+            Using rkey
+                Dim sPath As String = CStr(rkey.GetValue("InstallDir", Nothing))
+                Return sPath
+            End Using
 
         End If
         Return Nothing
@@ -115,8 +117,10 @@ Module modMain
 
         If Not rkey Is Nothing Then
 
-            Dim sPath As String = CStr(rkey.GetValue("InstallDir", Nothing))
-            Return sPath
+            Using rkey
+                Dim sPath As String = CStr(rkey.GetValue("InstallDir", Nothing))
+                Return sPath
+            End Using
 
         End If
         Return Nothing
