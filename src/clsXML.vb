@@ -817,7 +817,7 @@ Public Class clsXML
 	Private Sub SaveThemeNode()
 		'initialize progress bar
 		Call cInvoke.LabelTextInvoke("Saving theme settings")
-		Call cInvoke.ProgressMaxInvoke(m_cPanel.Count)
+		Call cInvoke.ProgressMaxInvoke(m_cTheme.Count)
 		
 		Dim cTheme As clsThemeSub
 		Dim i As Integer = 0
