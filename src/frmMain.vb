@@ -286,7 +286,7 @@ Public Class frmMain
         For Each objPanel In cPanelData
             If objPanel.IsDefault Then
                 If listPanel.InvokeRequired Then
-                    listPanel.Invoke(New clsInvoke.ApplyDelegate2(AddressOf ApplyListIndex), New Object() {i, -1})
+                    listPanel.Invoke(New clsInvoke.ApplyDelegate2(AddressOf ApplyListIndex), New Object() {i, 0})
                 Else
                     listPanel.Items(i).ImageIndex = 0
                 End If
