@@ -84,7 +84,7 @@ Public Class Process
     ' The ID is passed to OpenProcess with terminate access only. The handle is closed right after
     ' use, and the exit code is 0.
     Dim h As IntPtr = OpenProcess(PROCESS_TERMINATE, False, m_handle)
-    If h <> INVALID_HANDLE_VALUE Then
+    If h <> IntPtr.Zero Then
       Dim b As Boolean = TerminateProcess(h, 0)
       CloseHandle(h)
     End If
