@@ -675,8 +675,8 @@ Public Class clsXML
 					' The attribute indexer returns Nothing for a missing attribute, so .Value
 					' then throws NullReferenceException. A theme element without Name, PortImage
 					' or LandImage stops the load partway, and the themes read before it stay
-					' added.
-					Call m_cTheme.Add(xmlThemeNode.Attributes("Name").Value, m_cImage.Item(xmlThemeNode.Attributes("PortImage").Value), m_cImage.Item(xmlThemeNode.Attributes("LandImage").Value))
+					' added. An image that is gone (deleted while in use) gives way to the first one.
+					Call m_cTheme.Add(xmlThemeNode.Attributes("Name").Value, If(m_cImage.Item(xmlThemeNode.Attributes("PortImage").Value), m_cImage.Item(0)), If(m_cImage.Item(xmlThemeNode.Attributes("LandImage").Value), m_cImage.Item(0)))
 					'call delagate for changing progress bar value
 					Call cInvoke.ProgressValueInvoke(i)
 					i+=1
@@ -723,7 +723,9 @@ Public Class clsXML
 									sFile = sAttrValue
 								
 								Case "Theme"
-									sTheme = m_cTheme.Item(sAttrValue)
+									' A theme that is gone (deleted while in use) gives way to the
+									' first one, which every new panel gets.
+									sTheme = If(m_cTheme.Item(sAttrValue), m_cTheme.Item(0))
 									
 								Case "PortValue"
 									sPortValue = sAttrValue

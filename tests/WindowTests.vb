@@ -109,6 +109,34 @@ Public Class WindowTests
     End Sub
 
     <Fact>
+    Public Sub DeletedThemesAndImagesInUseGiveWayToTheFirstOnesFromTheNextStart()
+        Using dev As New Device()
+            Dim frm As frmMain = Device.OpenMain()
+            frm.tabMain.SelectedIndex = 1
+            Device.Answering(Device.Typing("Night", "OK"), AddressOf frm.mnuThemeAdd.PerformClick)
+            frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Theme 1")
+            Device.Answering(Device.Choosing("sky"), AddressOf frm.mnuThemeSetPortImage.PerformClick)
+            Device.Item(frm.listPanel, "About").Checked = True
+            Device.Answering(Device.Choosing("Night"), AddressOf frm.mnuPanelSetTheme.PerformClick)
+            frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Night")
+            frm.mnuThemeDel.PerformClick()
+            frm.tabMain.SelectedIndex = 2
+            frm.listImage.FocusedItem = Device.Item(frm.listImage, "sky")
+            frm.mnuImageDel.PerformClick()
+            frm.Close()
+
+            ' Closing and applying on the next start keep working, and save the first theme and image.
+            frm = Device.OpenMain()
+            Device.Answering(Device.Yes, AddressOf frm.mnuApply.PerformClick)
+            frm.Close()
+            frm = Device.OpenMain()
+            frm.Close()
+            Assert.Equal("Theme 1", Setting(dev, "/Settings/Panels/Panel[@Name = 'About']/Set[@Name = 'Theme']/@Value"))
+            Assert.Equal("field", Setting(dev, "/Settings/Themes/Theme[@Name = 'Theme 1']/@PortImage"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PanelChecksSelectAllReverseUncheckAndTap()
         Using dev As New Device()
             Dim frm As frmMain = Device.OpenMain()
