@@ -109,34 +109,6 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub DeletedThemesAndImagesInUseGiveWayToTheFirstOnesFromTheNextStart()
-        Using dev As New Device()
-            Dim frm As frmMain = Device.OpenMain()
-            frm.tabMain.SelectedIndex = 1
-            Device.Answering(Device.Typing("Night", "OK"), AddressOf frm.mnuThemeAdd.PerformClick)
-            frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Theme 1")
-            Device.Answering(Device.Choosing("sky"), AddressOf frm.mnuThemeSetPortImage.PerformClick)
-            Device.Item(frm.listPanel, "About").Checked = True
-            Device.Answering(Device.Choosing("Night"), AddressOf frm.mnuPanelSetTheme.PerformClick)
-            frm.listTheme.FocusedItem = Device.Item(frm.listTheme, "Night")
-            frm.mnuThemeDel.PerformClick()
-            frm.tabMain.SelectedIndex = 2
-            frm.listImage.FocusedItem = Device.Item(frm.listImage, "sky")
-            frm.mnuImageDel.PerformClick()
-            frm.Close()
-
-            ' Closing and applying on the next start keep working, and save the first theme and image.
-            frm = Device.OpenMain()
-            Device.Answering(Device.Yes, AddressOf frm.mnuApply.PerformClick)
-            frm.Close()
-            frm = Device.OpenMain()
-            frm.Close()
-            Assert.Equal("Theme 1", Setting(dev, "/Settings/Panels/Panel[@Name = 'About']/Set[@Name = 'Theme']/@Value"))
-            Assert.Equal("field", Setting(dev, "/Settings/Themes/Theme[@Name = 'Theme 1']/@PortImage"))
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub PanelChecksSelectAllReverseUncheckAndTap()
         Using dev As New Device()
             Dim frm As frmMain = Device.OpenMain()
@@ -204,7 +176,24 @@ Public Class WindowTests
             Assert.Equal(Device.Item(frm2.listImage, "sky").ImageIndex, Device.Item(frm2.listPanel, "About").ImageIndex)
             Assert.Equal(0, Device.Item(frm2.listPanel, "Calendar").ImageIndex)
             Assert.Equal({"Theme 1", "Night"}, Device.Names(frm2.listTheme.Items))
-            frm2.Dispose()
+
+            ' A theme and an image deleted while in use give way to the first ones from the next
+            ' start, where closing and applying keep working.
+            frm2.tabMain.SelectedIndex = 1
+            frm2.listTheme.FocusedItem = Device.Item(frm2.listTheme, "Theme 1")
+            Device.Answering(Device.Choosing("sky"), AddressOf frm2.mnuThemeSetLandImage.PerformClick)
+            frm2.listTheme.FocusedItem = Device.Item(frm2.listTheme, "Night")
+            frm2.mnuThemeDel.PerformClick()
+            frm2.tabMain.SelectedIndex = 2
+            frm2.listImage.FocusedItem = Device.Item(frm2.listImage, "sky")
+            frm2.mnuImageDel.PerformClick()
+            frm2.Close()
+            frm2 = Device.OpenMain()
+            Device.Answering(Device.Yes, AddressOf frm2.mnuApply.PerformClick)
+            frm2.Close()
+            Device.OpenMain().Close()
+            Assert.Equal("Theme 1", Setting(dev, "/Settings/Panels/Panel[@Name = 'About']/Set[@Name = 'Theme']/@Value"))
+            Assert.Equal("field", Setting(dev, "/Settings/Themes/Theme[@Name = 'Theme 1']/@LandImage"))
         End Using
     End Sub
 
