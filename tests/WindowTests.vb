@@ -177,8 +177,8 @@ Public Class WindowTests
             Assert.Equal(0, Device.Item(frm2.listPanel, "Calendar").ImageIndex)
             Assert.Equal({"Theme 1", "Night"}, Device.Names(frm2.listTheme.Items))
 
-            ' A theme and an image deleted while in use give way to the first ones from the next
-            ' start, where closing and applying keep working.
+            ' A theme and an image deleted while in use give way to the first ones when the settings
+            ' are read back, where applying and saving keep working.
             frm2.tabMain.SelectedIndex = 1
             frm2.listTheme.FocusedItem = Device.Item(frm2.listTheme, "Theme 1")
             Device.Answering(Device.Choosing("sky"), AddressOf frm2.mnuThemeSetLandImage.PerformClick)
@@ -188,10 +188,7 @@ Public Class WindowTests
             frm2.listImage.FocusedItem = Device.Item(frm2.listImage, "sky")
             frm2.mnuImageDel.PerformClick()
             frm2.Close()
-            frm2 = Device.OpenMain()
-            Device.Answering(Device.Yes, AddressOf frm2.mnuApply.PerformClick)
-            frm2.Close()
-            Device.OpenMain().Close()
+            modMain.Main({"Spb", "Default"})
             Assert.Equal("Theme 1", Setting(dev, "/Settings/Panels/Panel[@Name = 'About']/Set[@Name = 'Theme']/@Value"))
             Assert.Equal("field", Setting(dev, "/Settings/Themes/Theme[@Name = 'Theme 1']/@LandImage"))
         End Using
