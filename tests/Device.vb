@@ -122,7 +122,7 @@ Friend Class Device
                                  lstDone.Add(frm)
                                  ' Xvfb has no window manager to activate the dialog, which frmSelect fills on
                                  ' activation: do what one would.
-                                 If Form.ActiveForm IsNot frm Then GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {EventArgs.Empty})
+                                 If Form.ActiveForm IsNot frm Then Activate(frm)
                                  Try
                                      qAnswers.Dequeue()(frm)
                                  Catch ex As Exception
@@ -136,6 +136,11 @@ Friend Class Device
         tmr.Stop()
         If exFailed IsNot Nothing Then Throw New Exception("answer failed", exFailed)
         Assert.Empty(qAnswers)
+    End Sub
+
+    ''' <summary>Raises the form's Activated event, as a window manager does when it comes to the front.</summary>
+    Public Shared Sub Activate(ByVal frm As Form)
+        GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {EventArgs.Empty})
     End Sub
 
     ''' <summary>An answer that types sText into the form's text field and presses sButton.</summary>

@@ -245,7 +245,7 @@ Public Class WindowTests
                                  asChecked = Device.Names(frmSel.listSelection.CheckedItems)
                                  ' Another window and back: the list is filled anew, with the user's check.
                                  Device.Item(frmSel.listSelection, sOther).Checked = True
-                                 GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frmSel, {EventArgs.Empty})
+                                 Device.Activate(frmSel)
                                  asReturned = Device.Names(frmSel.listSelection.CheckedItems)
                                  frmSel.mnuMainOk.PerformClick()
                              End Sub, AddressOf frm.mnuThemeSetLandImage.PerformClick)
