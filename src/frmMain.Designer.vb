@@ -2,7 +2,7 @@
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
 
-    'Form°æ½Ã°¡ ±¸¼ºÇ» ¸®½ºÆ®¸¦ Á¤¸®ÇÕ´Ï´Ù.
+    'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then
@@ -50,8 +50,9 @@ Partial Class frmMain
     Friend WithEvents MenuItem32 As System.Windows.Forms.MenuItem
     Friend WithEvents mnuPanelSelectAll As System.Windows.Forms.MenuItem
     Friend WithEvents mnuPanelSelectRev As System.Windows.Forms.MenuItem
-    '¸Þ¸ðÁø ÇÃ·¡±×´Â °³³äÁ¤º¸´Â ÀÌÄÚµå¸¦ »ç¿ëÇÏ¿© ¼öÁ¤ÇÏ½Ê½Ã¿À.
-    '±×ÆíÁý±â¸¦ »ç¿ëÇÏ¿© ¼öÁ¤ÇÏÁö ¸¶½Ê½Ã¿À.
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.
+    'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.mnuFile = New System.Windows.Forms.MainMenu

@@ -45,9 +45,9 @@ Public Class frmMain
         ' Below 192 DPI the status row takes 20 pixels under the tab control; otherwise it takes
         ' 36. Example: at 96 DPI with panelMain 191 high, tabMain becomes 171 and the status row
         ' sits at 173.
-        If Me.AutoScaleDimensions.Width < 192 Then     ' if VGA mode
+        If Me.AutoScaleDimensions.Width < 192 Then     ' if QVGA mode
             tabMain.Height = panelMain.Height - 20
-        Else                           ' if QVGA mode
+        Else                           ' if VGA mode
             tabMain.Height = panelMain.Height - 36
         End If
         labelStatus.Top = tabMain.Height + 2
@@ -83,7 +83,7 @@ Public Class frmMain
 
         Dim ThreadInit As System.Threading.Thread
 
-        ' °´Ã¼ÃʱâÈ­ ÄÚµå´Â Windows Form µðÀÚ³Ê¿¡ ÇÊ¿ä ÇÕ´Ï´Ù.
+        'This call is required by the Windows Form Designer.
         InitializeComponent()
 
         listImage.SmallImageList = cImageData.SmallThumbList
@@ -123,7 +123,7 @@ Public Class frmMain
 
                 ' cImageData's folder can only be set once cMain exists, because the path comes
                 ' from it.
-                cImageData.ImageFolder = cMain.ImagePath    ' cMainÀÌ »õ·Î ÀÎ½ºÅϽº ÇÒ´ç ÈÄ¿¡ ÇÊ¿ä
+                cImageData.ImageFolder = cMain.ImagePath
 
                 frmSel = New frmSelect(cImageData, cThemeData, frmSelect.SelectType.Image)
 
