@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Xml
 
 ''' <summary>
-''' Collection of loaded themes (clsMenuSub). It also owns the thumbnail image lists; index 0 of
+''' Collection of loaded menus (clsMenuSub). It also owns the thumbnail image lists; index 0 of
 ''' each list is always the built-in menu.png thumbnail.
 ''' </summary>
 Public Class clsMenuData
@@ -52,7 +52,7 @@ Public Class clsMenuData
     m_imgSmallThumb.ImageSize = New Size(m_nWidthS, m_nHeightS)
     m_imgLargeThumb.ImageSize = New Size(m_nWidthL, m_nHeightL)
 
-    ' These first images sit at index 0, the fallback that Add(FileName) uses for themes without a
+    ' These first images sit at index 0, the fallback that Add(FileName) uses for menus without a
     ' preview.png.
     m_imgSmallThumb.Images.Add(CtrlThumb.getThumb(imageMenuBack, m_nWidthS, m_nHeightS))
     m_imgLargeThumb.Images.Add(CtrlThumb.getThumb(imageMenuBack, m_nWidthL, m_nHeightL))
@@ -85,7 +85,7 @@ Public Class clsMenuData
 
 
   ''' <summary>
-  ''' Returns Nothing and adds nothing when a theme with the same Name exists. The match is
+  ''' Returns Nothing and adds nothing when a menu with the same Name exists. The match is
   ''' case-sensitive, unlike the string indexer. The ListView is not touched.
   ''' </summary>
   Public Function Add(ByVal Value As clsMenuSub) As clsMenuSub
@@ -102,7 +102,7 @@ Public Class clsMenuData
   End Function
 
   ''' <summary>
-  ''' Loads one theme from its settings XML file. Returns Nothing if the file is missing, or if it
+  ''' Loads one menu from its data.xml file. Returns Nothing if the file is missing, or if it
   ''' fails to parse, which also shows a message box. Unlike the other overload, no duplicate-name
   ''' check is made.
   ''' </summary>
@@ -166,11 +166,11 @@ Public Class clsMenuData
 
 
     fiFile = New FileInfo(FileName)
-    ' The name is the last folder of the path. For example, "\Themes\Blue" gives "Blue".
+    ' The name is the last folder of the path. For example, "\Menus\Blue\data.xml" gives "Blue".
     newItem.Name = Path.GetFileName(fiFile.DirectoryName)
 
 
-    ' Only themes added after ListView is set appear in it. Earlier ones are not back-filled.
+    ' Only menus added after ListView is set appear in it. Earlier ones are not back-filled.
     If Not (m_listMenu Is Nothing) Then
       m_listMenu.Items.Add(New ListViewItem(newItem.Name))
 
@@ -184,7 +184,7 @@ Public Class clsMenuData
           m_imgLargeThumb.Images.Add(CtrlThumb.getThumb(New Bitmap(Path.GetFullPath(strThumbFile)), m_nWidthL, m_nHeightL))
           m_listMenu.Items(m_listMenu.Items.Count - 1).ImageIndex = m_imgLargeThumb.Images.Count - 1
         Catch ex As Exception
-          ' On failure the item keeps no assigned image index. The theme is still added below.
+          ' On failure the item keeps no assigned image index. The menu is still added below.
           MsgBox("Failed to load '" + strThumbFile + "' file" & vbCrLf & vbCrLf & ex.Message)
         End Try
       Else
@@ -235,7 +235,7 @@ Public Class clsMenuData
   End Property
 
   ''' <summary>
-  ''' Lookup is case-insensitive. Returns Nothing when no theme matches.
+  ''' Lookup is case-insensitive. Returns Nothing when no menu matches.
   ''' </summary>
   Default Public Property Items(ByVal Name As String) As clsMenuSub
     Get
@@ -252,7 +252,7 @@ Public Class clsMenuData
     End Get
     Set(ByVal Value As clsMenuSub)
 
-      ' Replaces every theme whose name matches. Does nothing when none match.
+      ' Replaces every menu whose name matches. Does nothing when none match.
       For nIndex As Integer = 0 To Me.InnerList.Count - 1
         If DirectCast(Me.InnerList(nIndex), clsMenuSub).Name.ToLower = Name.ToLower Then
           Me.InnerList(nIndex) = Value

@@ -1,5 +1,5 @@
 ''' <summary>
-''' One theme: its folder name, its panel list (MenuData) and its screen-size values (Resolution).
+''' One menu: its folder name, its panel list (MenuData) and its screen-size values (Resolution).
 ''' </summary>
 Public Class clsMenuSub
   Inherits CollectionBase
