@@ -27,7 +27,7 @@ Public Class clsPanelData
 
     Public Function Add(sName As String, sFileName As String, objTheme As clsThemeSub, sPortValue As String, sLandValue As String, _
                         sDialog As String, _
-                        sDialogDef As String, sCacheDef As String, sMenuSense As String, sMenuDef As String, bIsDefalut As Boolean)
+                        sDialogDef As String, sCacheDef As String, sMenuSense As String, sMenuDef As String, bIsDefault As Boolean)
 
         ' A duplicate name adds nothing and returns Nothing. The ListView is left unchanged.
         For Each item As clsPanelSub In Me.InnerList
@@ -48,7 +48,7 @@ Public Class clsPanelData
         objPanel.CacheDefault = sCacheDef
         objPanel.MenuSense = sMenuSense
         objPanel.MenuDefault = sMenuDef
-        objPanel.IsDefault = bIsDefalut
+        objPanel.IsDefault = bIsDefault
         InnerList.Add(objPanel)
 
         ' The ListView is updated only when one is attached. Otherwise the panel is only stored.
@@ -62,7 +62,7 @@ Public Class clsPanelData
                 If objTheme Is Nothing Then Return objPanel
 
                 If Not (objTheme.PortImage Is Nothing) Then
-                    If bIsDefalut Then
+                    If bIsDefault Then
                         ' Row index InnerList.Count - 1 is the row just added. This holds only
                         ' while the ListView rows stay parallel to InnerList. A default panel
                         ' always gets image 0, whatever the theme's image.
@@ -155,12 +155,12 @@ End Class
 ''' </summary>
 Public Class clsPanelSub
     Private m_sName As String
-    Private m_clsThemeData As New clsThemeSub
+    Private m_clsTheme As New clsThemeSub
     Private m_bIsDefault As Boolean
 
     Private m_sFile As String
     Private m_sPortValue As String
-    Private m_sLaneValue As String
+    Private m_sLandValue As String
 
     Private m_sDialog As String
     Private m_sDialogDef As String
@@ -179,10 +179,10 @@ Public Class clsPanelSub
 
     Public Property Theme As clsThemeSub
         Get
-            Return m_clsThemeData
+            Return m_clsTheme
         End Get
         Set(ByVal Value As clsThemeSub)
-            m_clsThemeData = Value
+            m_clsTheme = Value
         End Set
     End Property
 
@@ -239,10 +239,10 @@ Public Class clsPanelSub
     End Property
     Public Property LandValue As String
         Get
-            Return m_sLaneValue
+            Return m_sLandValue
         End Get
         Set(ByVal Value As String)
-            m_sLaneValue = Value
+            m_sLandValue = Value
         End Set
     End Property
 
