@@ -12,7 +12,7 @@ Public Class clsImageData
     Inherits CollectionBase
 
     Private m_sImageFolder As String
-    Private m_clsThemeSub As New clsImageSub
+    Private m_clsImageSub As New clsImageSub
     Private m_nIndex As Integer = -1
     Private m_imgSmallThumb As New ImageList
     Private m_imgLargeThumb As New ImageList
@@ -71,8 +71,8 @@ Public Class clsImageData
     Public Function Add(ByVal sFilePath As String) As clsImageSub
         Dim clsImageSubData As New clsImageSub
 
-        For Each clsImage As Object In InnerList
-            If Path.GetFileName(CType(clsImage, clsImageSub).FilePath).ToLower = Path.GetFileName(sFilePath).ToLower Then
+        For Each clsImage As clsImageSub In InnerList
+            If Path.GetFileName(clsImage.FilePath).ToLower = Path.GetFileName(sFilePath).ToLower Then
                 Return Nothing
             End If
         Next
@@ -132,15 +132,15 @@ Public Class clsImageData
     ''' ignored. A name already in use, compared without case, only shows a message.
     ''' </summary>
     Public Sub Rename(ByVal nIndex As Integer, ByVal sNewName As String)
-        Dim clsImageData As clsImageSub
+        Dim clsImage As clsImageSub
         Dim fiImage As FileInfo
         Dim sNewPath As String
 
         If nIndex > InnerList.Count - 1 Or nIndex < 0 Then
             Exit Sub
         End If
-        For Each clsImageData In InnerList
-            If clsImageData.Name.ToLower = sNewName.ToLower Then
+        For Each clsImage In InnerList
+            If clsImage.Name.ToLower = sNewName.ToLower Then
                 MsgBox("This name is not available", , "Error")
                 Exit Sub
             End If
@@ -247,11 +247,11 @@ Public Class clsImageData
 
     Default Public Property Item(ByVal sName As String) As clsImageSub
         Get
-            Dim clsImageData As clsImageSub
-            For Each clsImageData In InnerList
+            Dim clsImage As clsImageSub
+            For Each clsImage In InnerList
                 ' Exact, case-sensitive match; the first hit wins.
-                If clsImageData.Name = sName Then
-                    Return clsImageData
+                If clsImage.Name = sName Then
+                    Return clsImage
                 End If
             Next
             Return Nothing
@@ -275,7 +275,7 @@ Public Class clsImageData
         Dim W As Integer = image.Width
         Dim H As Integer = image.Height
 
-        Dim sFactor As Double = W / H
+        Dim dFactor As Double = W / H
 
         Dim rW As Integer
         Dim rH As Integer
@@ -284,10 +284,10 @@ Public Class clsImageData
         ' into 64×64: rW = 64, rH = 38, rY = 13.
         If image.Width >= image.Height Then
             rW = nX
-            rH = rW / sFactor
+            rH = rW / dFactor
         Else
             rH = nY
-            rW = rH * sFactor
+            rW = rH * dFactor
         End If
 
         Dim rX As Integer = (nX - rW) / 2

@@ -695,7 +695,7 @@ Public Class clsXML
 					'initialize values
 					Dim sName As String = xmlPanelNode.Attributes("Name").Value
 					Dim sFile As String = ""
-					Dim sTheme As New clsThemeSub
+					Dim cTheme As New clsThemeSub
 					Dim sPortValue As String = ""
 					Dim sLandValue As String = ""
 					Dim sDialog As String = ""
@@ -725,7 +725,7 @@ Public Class clsXML
 								Case "Theme"
 									' A theme that is gone (deleted while in use) gives way to the
 									' first one, which every new panel gets.
-									sTheme = If(m_cTheme.Item(sAttrValue), m_cTheme.Item(0))
+									cTheme = If(m_cTheme.Item(sAttrValue), m_cTheme.Item(0))
 									
 								Case "PortValue"
 									sPortValue = sAttrValue
@@ -757,7 +757,7 @@ Public Class clsXML
 						Next
 					End If
 					'add the value to the panel collection
-					Call m_cPanel.Add(sName, sFile, sTheme, sPortValue, sLandValue, sDialog, sDialogDef, sCacheDefault, sMenuSense, sMenuDefault, bDefault)
+					Call m_cPanel.Add(sName, sFile, cTheme, sPortValue, sLandValue, sDialog, sDialogDef, sCacheDefault, sMenuSense, sMenuDefault, bDefault)
 					
 					'call delagate for changing progress bar value
 					Call cInvoke.ProgressValueInvoke(i)
