@@ -152,14 +152,14 @@ Public Class clsMainProcess
 
 #Region "Subs and Functions"
     Public Sub ShowInitForm()
-        Dim WidthCenter As Integer
-        Dim HeightCenter As Integer
-        WidthCenter = Screen.PrimaryScreen.Bounds.Width
-        HeightCenter = Screen.PrimaryScreen.Bounds.Height
+        Dim nScreenWidth As Integer
+        Dim nScreenHeight As Integer
+        nScreenWidth = Screen.PrimaryScreen.Bounds.Width
+        nScreenHeight = Screen.PrimaryScreen.Bounds.Height
         ' Top is set to half the screen height, e.g. 320 gives 160. Left centres the form
         ' horizontally.
-        m_frmProgress.Top = HeightCenter - (HeightCenter / 2)
-        m_frmProgress.Left = (WidthCenter - m_frmProgress.Width) / 2
+        m_frmProgress.Top = nScreenHeight - (nScreenHeight / 2)
+        m_frmProgress.Left = (nScreenWidth - m_frmProgress.Width) / 2
         m_frmProgress.Show()
     End Sub
 
@@ -171,8 +171,8 @@ Public Class clsMainProcess
         'getting images files from Image directory
         Dim sExt As String
         Dim asImage() As String
-        Dim sTempImg As String
-        Dim asImageArray(), sImageArray As String
+        Dim sImageFile As String
+        Dim asImageExt(), sImageExt As String
         Dim lpCtr As Integer
 
         If Not Directory.Exists(ImagePath) Then
@@ -184,18 +184,18 @@ Public Class clsMainProcess
             cInvoke.LabelTextInvoke("Getting images")
 
             lpCtr = 0
-            ReDim asImageArray(3)
-            asImageArray(0) = "png"
-            asImageArray(1) = "jpg"
-            asImageArray(2) = "bmp"
-            asImageArray(3) = "png"
+            ReDim asImageExt(3)
+            asImageExt(0) = "png"
+            asImageExt(1) = "jpg"
+            asImageExt(2) = "bmp"
+            asImageExt(3) = "png"
 
-            For Each sTempImg In asImage
-                sExt = Path.GetExtension(sTempImg).ToLower
+            For Each sImageFile In asImage
+                sExt = Path.GetExtension(sImageFile).ToLower
                 sExt = Mid(sExt, 2)
-                For Each sImageArray In asImageArray
-                    If sExt.ToLower = sImageArray.ToLower Then
-                        m_cImageData.Add(sTempImg)
+                For Each sImageExt In asImageExt
+                    If sExt.ToLower = sImageExt.ToLower Then
+                        m_cImageData.Add(sImageFile)
                         Exit For
                     End If
                 Next
@@ -209,13 +209,13 @@ Public Class clsMainProcess
     End Sub
 
     Public Sub CopyBackGrdXML()
-        Dim projFolder As String
-        Dim imgFolder As String
+        Dim sSrcFolder As String
+        Dim sDestFolder As String
 
-        projFolder = TempBackgroundPath
-        imgFolder = TempLayoutPath
+        sSrcFolder = TempBackgroundPath
+        sDestFolder = TempLayoutPath
 
-        CopyDir(New System.IO.DirectoryInfo(projFolder), imgFolder)
+        CopyDir(New System.IO.DirectoryInfo(sSrcFolder), sDestFolder)
     End Sub
 
     ''' <summary>
@@ -502,7 +502,7 @@ Public Class clsMainProcess
     ''' MakeBackgroundIndex for the comparison to hold.
     ''' </summary>
     Private Function IsImgChanged() As Boolean
-        Dim sMenu As String
+        Dim sImage As String
         Dim clsPanel As clsPanelSub
         Dim aImgList As ArrayList
         Dim aZipList As ArrayList
@@ -515,11 +515,11 @@ Public Class clsMainProcess
                 bPort = False
                 bLand = False
 
-                For Each sMenu In aImgList
-                    If sMenu = clsPanel.Theme.PortImage.Name Then
+                For Each sImage In aImgList
+                    If sImage = clsPanel.Theme.PortImage.Name Then
                         bPort = True
                     End If
-                    If sMenu = clsPanel.Theme.LandImage.Name Then
+                    If sImage = clsPanel.Theme.LandImage.Name Then
                         bLand = True
                     End If
                 Next
@@ -576,18 +576,18 @@ Public Class clsMainProcess
     Private Sub MakeBackgroundIndex()
         Dim clsPanel As clsPanelSub
         Dim aImgList As New ArrayList
-        Dim sMenu As String
+        Dim sImage As String
 
         For Each clsPanel In m_cPanelData
             If Not clsPanel.Theme Is Nothing Then
                 Dim bPort As Boolean = False
                 Dim bLand As Boolean = False
 
-                For Each sMenu In aImgList
-                    If sMenu = clsPanel.Theme.PortImage.Name Then
+                For Each sImage In aImgList
+                    If sImage = clsPanel.Theme.PortImage.Name Then
                         bPort = True
                     End If
-                    If sMenu = clsPanel.Theme.LandImage.Name Then
+                    If sImage = clsPanel.Theme.LandImage.Name Then
                         bLand = True
                     End If
                 Next
@@ -641,17 +641,16 @@ Public Class clsMainProcess
 
         xmlSkinItems.AppendChild(xmlSkinItem)
 
-        Dim sTheme As String
         Dim xmlTheme As XmlElement
         Dim xmlThemeName As XmlAttribute
         Dim xmlThemeImage As XmlAttribute
 
-        For Each sTheme In aImgList
+        For Each sImage In aImgList
             xmlTheme = xmlMain.CreateElement("Bitmap")
             xmlThemeName = xmlMain.CreateAttribute("Name")
-            xmlThemeName.Value = sTheme
+            xmlThemeName.Value = sImage
             xmlThemeImage = xmlMain.CreateAttribute("Image")
-            xmlThemeImage.Value = sTheme & ".bmp"
+            xmlThemeImage.Value = sImage & ".bmp"
             xmlTheme.Attributes.Append(xmlThemeName)
             xmlTheme.Attributes.Append(xmlThemeImage)
             xmlSkinItem.AppendChild(xmlTheme)
@@ -685,7 +684,7 @@ Public Class clsMainProcess
         cInvoke.ProgressMaxInvoke(clsImgData.Count)
 
         Dim sFile As String
-        Dim bResized As System.Drawing.Bitmap
+        Dim bmpResized As System.Drawing.Bitmap
 
         lpCtr = 0
         For Each clsImg In clsImgData
@@ -703,20 +702,20 @@ Public Class clsMainProcess
 
             If clsImg.Bitmap.Width > clsImg.Bitmap.Height Then
                 If clsImg.Bitmap.Width = nWidth And clsImg.Bitmap.Height = nHeight Then
-                    bResized = clsImg.Bitmap
+                    bmpResized = clsImg.Bitmap
                 Else
                     ' An image wider than it is tall is stretched to landscape (nHeight by nWidth,
                     ' e.g. 320x240). Square and tall images go to portrait (240x320).
-                    bResized = ImageResize(clsImg.Bitmap, nHeight, nWidth)
+                    bmpResized = ImageResize(clsImg.Bitmap, nHeight, nWidth)
                 End If
             Else
                 If clsImg.Bitmap.Width = nWidth And clsImg.Bitmap.Height = nHeight Then
-                    bResized = clsImg.Bitmap
+                    bmpResized = clsImg.Bitmap
                 Else
-                    bResized = ImageResize(clsImg.Bitmap, nWidth, nHeight)
+                    bmpResized = ImageResize(clsImg.Bitmap, nWidth, nHeight)
                 End If
             End If
-            bResized.Save(Path.GetFullPath(sFile), Imaging.ImageFormat.Bmp)
+            bmpResized.Save(Path.GetFullPath(sFile), Imaging.ImageFormat.Bmp)
             cInvoke.ProgressValueInvoke(lpCtr)
             lpCtr = lpCtr + 1
             System.Windows.Forms.Application.DoEvents()
@@ -827,22 +826,22 @@ Public Class clsMainProcess
         Dim sMenuPath As String
         Dim fInfo As FileInfo
         Dim myDirInfo As DirectoryInfo
-        Dim lst1 As ArrayList
+        Dim aFiles As ArrayList
         Dim sMenuFile As String
         Dim sStatFile As String
         Dim clsPanel As clsPanelSub
         Dim lpCtr As Integer, bFound As Boolean
 
         myDirInfo = New DirectoryInfo(m_sTempLayoutPath)
-        lst1 = New ArrayList(myDirInfo.GetFiles())
+        aFiles = New ArrayList(myDirInfo.GetFiles())
 
         'Remove Existing Menu layouts
-        For Each fInfo In lst1
+        For Each fInfo In aFiles
             Dim sFile As String = fInfo.Name
-            Dim sMenu As String = "MobileSense_Menu_"
+            Dim sPrefix As String = "MobileSense_Menu_"
 
-            If sFile.Length > sMenu.Length Then
-                If sFile.Substring(0, sMenu.Length).ToLower = sMenu.ToLower Then
+            If sFile.Length > sPrefix.Length Then
+                If sFile.Substring(0, sPrefix.Length).ToLower = sPrefix.ToLower Then
                     fInfo.Delete()
                 End If
             End If
@@ -852,8 +851,8 @@ Public Class clsMainProcess
 
         'Copy Menu Layout Files
         myDirInfo = New DirectoryInfo(sMenuPath)
-        lst1 = New ArrayList(myDirInfo.GetFiles())
-        For Each fInfo In lst1
+        aFiles = New ArrayList(myDirInfo.GetFiles())
+        For Each fInfo In aFiles
             ' CopyTo without overwrite throws if a file of that name already exists. Script names
             ' must not clash with files left after the prefix cleanup.
             fInfo.CopyTo(TempLayoutPath & "\" & fInfo.Name)
@@ -899,7 +898,7 @@ Public Class clsMainProcess
         Dim clsPanel As clsPanelSub
         Dim clsTheme As New clsThemeData
         Dim clsThemeTemp As clsThemeSub
-        Dim sFiles As ArrayList
+        Dim aFiles As ArrayList
         Dim myDirInfo As DirectoryInfo
         Dim fInfo As FileInfo
 
@@ -914,15 +913,15 @@ Public Class clsMainProcess
 
         'Delete duplicate setting
         myDirInfo = New DirectoryInfo(m_sTempLayoutPath)
-        sFiles = New ArrayList(myDirInfo.GetFiles())
+        aFiles = New ArrayList(myDirInfo.GetFiles())
 
         'Remove Existing Background layouts
-        For Each fInfo In sFiles
+        For Each fInfo In aFiles
             Dim sFile As String = fInfo.Name
-            Dim sMenu As String = "MobileSense_Background_"
+            Dim sPrefix As String = "MobileSense_Background_"
 
-            If sFile.Length > sMenu.Length Then
-                If sFile.Substring(0, sMenu.Length).ToLower = sMenu.ToLower Then
+            If sFile.Length > sPrefix.Length Then
+                If sFile.Substring(0, sPrefix.Length).ToLower = sPrefix.ToLower Then
                     fInfo.Delete()
                 End If
             End If
@@ -975,17 +974,17 @@ Public Class clsMainProcess
     ''' a row for the same entry shows a message and skips it.
     ''' </summary>
     Private Sub ZipErrorHandler(ByVal sender As Object, ByVal e As Ionic.Zip.ZipErrorEventArgs)
-        Static FN_nUpdate As String
-        Static FN_nCnt As Integer
+        Static sLastEntry As String
+        Static nErrorCount As Integer
 
-        If FN_nUpdate = e.CurrentEntry.FileName Then
-            FN_nCnt += 1
+        If sLastEntry = e.CurrentEntry.FileName Then
+            nErrorCount += 1
         Else
-            FN_nUpdate = e.CurrentEntry.FileName
-            FN_nCnt = 0
+            sLastEntry = e.CurrentEntry.FileName
+            nErrorCount = 0
         End If
 
-        If FN_nCnt <= 3 Then
+        If nErrorCount <= 3 Then
             e.CurrentEntry.ZipErrorAction = Ionic.Zip.ZipErrorAction.Retry
         Else
             'Log or ignore the error as you please.
@@ -1002,7 +1001,7 @@ Public Class clsMainProcess
 
         For Each clsPanel As clsPanelSub In m_cPanelData
             Dim xmlDoc As New XmlDocument
-            Dim sTemp1 As String = TempLayoutPath & "\" & clsPanel.File
+            Dim sPanelFile As String = TempLayoutPath & "\" & clsPanel.File
             Dim sDialog As String = "/Layouts/Layers/Layer[@Name = 'Background']/@Dialog"
             Dim sCache As String = "/Layouts/General/LayerAlign/@Cache"
             Dim sStatus As String = "/Layouts/Layers/Layer[@Name = 'Menu']/@Dialog"
@@ -1014,8 +1013,8 @@ Public Class clsMainProcess
             ' width.
             Dim s400x240 As String = "/Layouts/Layout[@Name = '400x240']/General/Rect/@Width"
 
-            If File.Exists(sTemp1) Then
-                xmlDoc.Load(sTemp1)
+            If File.Exists(sPanelFile) Then
+                xmlDoc.Load(sPanelFile)
 
                 ' Default panels get back their stored Dialog and Cache values. Other panels point
                 ' at their generated background layout instead.
@@ -1105,11 +1104,11 @@ Public Class clsMainProcess
                     End If
                 End If
 
-                xmlDoc.Save(sTemp1)
+                xmlDoc.Save(sPanelFile)
             Else
                 ' A missing panel file is reported and skipped. The loop goes on, so the progress
                 ' count still advances.
-                MsgBox(sTemp1 & " file not found." & vbNewLine & vbNewLine & _
+                MsgBox(sPanelFile & " file not found." & vbNewLine & vbNewLine & _
                        "Skip this file and continue", MsgBoxStyle.Critical, "Error")
             End If
 
@@ -1148,13 +1147,13 @@ Public Class clsMainProcess
             Exit Sub
         End If
 
-        Dim aTemp As New ArrayList(Directory.GetDirectories(MenuPath))
-        Dim iCount As Integer = aTemp.Count
+        Dim aMenuFolders As New ArrayList(Directory.GetDirectories(MenuPath))
+        Dim iCount As Integer = aMenuFolders.Count
 
         cInvoke.LabelTextInvoke("Get Menus")
         cInvoke.ProgressMaxInvoke(iCount)
 
-        Dim sTemp As String, lpCtr As Integer = 0
+        Dim sMenuFolder As String, lpCtr As Integer = 0
         Dim clsImage As clsImageData
         Dim iTotal As Integer = 0
 
@@ -1162,10 +1161,10 @@ Public Class clsMainProcess
 
 
         'Fill Menu data
-        For Each sTemp In aTemp
+        For Each sMenuFolder In aMenuFolders
             ' Only subfolders holding data.xml are added as menus. Others are passed over.
-            If File.Exists(sTemp & "\data.xml") Then
-                m_cMenuData.Add(sTemp & "\data.xml")
+            If File.Exists(sMenuFolder & "\data.xml") Then
+                m_cMenuData.Add(sMenuFolder & "\data.xml")
                 iTotal += 1
             End If
 
