@@ -1,13 +1,12 @@
 Imports System.Runtime.InteropServices
 Namespace ToolHelp
 ''' <summary>
-''' Lists device processes through a toolhelp snapshot and can end one. m_handle holds the process
-''' ID, not an open handle.
+''' Lists device processes through a toolhelp snapshot and can end one by its process ID.
 ''' </summary>
 Public Class Process
 
   Private m_processName As String
-  Private m_handle As IntPtr
+  Private m_processId As IntPtr
   Private m_threadCount As Int32
   Private m_baseAddress As Int64
   Private Const TH32CS_SNAPPROCESS As Int32 = &H2
@@ -24,13 +23,13 @@ Public Class Process
 
   Public Declare Function CloseToolhelp32Snapshot Lib "toolhelp.dll" _
       Alias "CloseToolhelp32Snapshot" _
-          (ByVal m_handle As IntPtr) As Int32
+          (ByVal hSnapshot As IntPtr) As Int32
 
   Public Declare Function Process32First Lib "toolhelp.dll" _
-      Alias "Process32First" (ByVal m_handle As IntPtr, ByVal pe As Byte()) As Int32
+      Alias "Process32First" (ByVal hSnapshot As IntPtr, ByVal pe As Byte()) As Int32
 
   Public Declare Function Process32Next Lib "toolhelp.dll" _
-      Alias "Process32Next" (ByVal m_handle As IntPtr, ByVal pe As Byte()) As Int32
+      Alias "Process32Next" (ByVal hSnapshot As IntPtr, ByVal pe As Byte()) As Int32
 
   Private Declare Function OpenProcess Lib "coredll.dll" _
       (ByVal flags As Int32, ByVal fInherit As Boolean, ByVal PID As Int32) As IntPtr
@@ -39,14 +38,14 @@ Public Class Process
       (ByVal hProcess As IntPtr, ByVal ExitCode As UInt32) As Boolean
 
   Private Declare Function CloseHandle Lib "coredll.dll" _
-      (ByVal m_handle As IntPtr) As Boolean
+      (ByVal hObject As IntPtr) As Boolean
 
   Public Sub New()
 
   End Sub
 
   Private Sub New(ByVal id As IntPtr, ByVal procname As String, ByVal threadcount As Int32, ByVal baseaddress As Int64)
-    m_handle = id
+    m_processId = id
     m_processName = procname
     m_threadCount = threadcount
     m_baseAddress = baseaddress
@@ -70,7 +69,7 @@ Public Class Process
 
   Public ReadOnly Property Handle() As Int32
     Get
-      Return m_handle
+      Return m_processId
     End Get
   End Property
 
@@ -83,7 +82,7 @@ Public Class Process
   Public Sub Kill()
     ' The ID is passed to OpenProcess with terminate access only. The handle is closed right after
     ' use, and the exit code is 0.
-    Dim h As IntPtr = OpenProcess(PROCESS_TERMINATE, False, m_handle)
+    Dim h As IntPtr = OpenProcess(PROCESS_TERMINATE, False, m_processId)
     If h <> IntPtr.Zero Then
       Dim b As Boolean = TerminateProcess(h, 0)
       CloseHandle(h)
@@ -104,29 +103,28 @@ Public Class Process
 
   Public Shared Function GetProcesses() As Process()
     Dim col As New ArrayList()
-    ' The returned value is a snapshot handle, despite the variable name. It must be released with
-    ' CloseToolhelp32Snapshot.
-    Dim processId As IntPtr = CreateToolhelp32Snapshot(TH32CS_SNAPPROCESS + TH32CS_SNAPNOHEAPS, 0)
-    If processId.ToInt32() > 0 Then
+    ' The snapshot handle must be released with CloseToolhelp32Snapshot.
+    Dim hSnapshot As IntPtr = CreateToolhelp32Snapshot(TH32CS_SNAPPROCESS + TH32CS_SNAPNOHEAPS, 0)
+    If hSnapshot.ToInt32() > 0 Then
       Try
         Dim pe As New ProcessEntry32
         ' The buffer carries dwSize at offset 0, as the first call requires. The same buffer is
         ' reused for every Process32Next, so dwSize stays set.
         Dim data() As Byte = pe.ToByteArray()
-        Dim bret As Int32 = Process32First(processId, data)
+        Dim bret As Int32 = Process32First(hSnapshot, data)
         Dim p As Process
         ' The loop stops at the first result other than 1, which means no more entries.
         Do While (bret = 1)
           pe = New ProcessEntry32(data)
           p = New Process(New IntPtr(pe.PID), pe.Name, pe.ThreadCount, pe.BaseAddress)
           col.Add(p)
-          bret = Process32Next(processId, data)
+          bret = Process32Next(hSnapshot, data)
         Loop
       Catch ex As Exception
         ' Only the message of the inner exception is kept.
         Throw New Exception("Exception: " & ex.Message)
       End Try
-      CloseToolhelp32Snapshot(processId)
+      CloseToolhelp32Snapshot(hSnapshot)
       Return col.ToArray(GetType(Process))
     Else
       ' A snapshot handle of zero or below ends here.
