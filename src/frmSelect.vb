@@ -175,13 +175,13 @@ Partial Public Class frmSelect
     End Sub
 
     Private Sub mnuLarge_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuLarge.Click, mnuSmall.Click, mnuList.Click
-        Dim Selected As String = CType(sender, MenuItem).Text
+        Dim sCaption As String = CType(sender, MenuItem).Text
         ' This matches on the menu text, so the three items must keep distinct captions.
-        If Selected = Me.mnuLarge.Text Then
+        If sCaption = Me.mnuLarge.Text Then
             Me.listSelection.View = View.LargeIcon
-        ElseIf Selected = Me.mnuSmall.Text Then
+        ElseIf sCaption = Me.mnuSmall.Text Then
             Me.listSelection.View = View.SmallIcon
-        ElseIf Selected = Me.mnuList.Text Then
+        ElseIf sCaption = Me.mnuList.Text Then
             Me.listSelection.View = View.List
         End If
     End Sub

@@ -6,7 +6,7 @@ Module modMain
             Application.Run(My.Forms.frmMain)
         Else
             Dim cImage As clsImageData
-            Dim m_cMain As clsMainProcess
+            Dim cMain As clsMainProcess
             Dim cMenuPort As clsMenuData
             Dim cPanelLand As clsPanelData
             Dim cPanelPort As clsPanelData
@@ -30,15 +30,15 @@ Module modMain
 
             ' Arguments are joined with single spaces to rebuild a menu name the command line
             ' split, e.g. "My Menu" passed as two words.
-            For Each strPname As String In sParam
+            For Each strParam As String In sParam
                 If sMenu = "" Then
-                    sMenu = strPname
+                    sMenu = strParam
                 Else
-                    sMenu = sMenu & " " & strPname
+                    sMenu = sMenu & " " & strParam
                 End If
             Next
 
-            m_cMain = New clsMainProcess(cImage, cTheme, cPanelPort, cMenuPort, _
+            cMain = New clsMainProcess(cImage, cTheme, cPanelPort, cMenuPort, _
                   cPanelLand, _
                   ofrmFloating.progressMain, ofrmFloating.labelStatus)
 
@@ -54,7 +54,7 @@ Module modMain
                 Return
             End If
 
-            m_cMain.MobileShellPath = strMobileShellPath
+            cMain.MobileShellPath = strMobileShellPath
 
             If strMobileSensePath = Nothing Then
                 MsgBox("MobileSense path not found in registry" & ControlChars.CrLf & _
@@ -63,9 +63,9 @@ Module modMain
                 Return
             End If
 
-            m_cMain.MobileSensePath = strMobileSensePath
+            cMain.MobileSensePath = strMobileSensePath
 
-            cImage.ImageFolder = m_cMain.ImagePath
+            cImage.ImageFolder = cMain.ImagePath
 
             nX = Screen.PrimaryScreen.Bounds.Width
             nY = Screen.PrimaryScreen.Bounds.Height
@@ -78,17 +78,17 @@ Module modMain
             ' This lets the progress form paint before the long work below runs on this thread.
             Application.DoEvents()
 
-            m_cMain.GetImages()
-            m_cMain.GetSettings()
-            m_cMain.LoadMenus()
+            cMain.GetImages()
+            cMain.GetSettings()
+            cMain.LoadMenus()
 
-            m_cMain.MenuName = sMenu
-            m_cMain.ApplySettings(True, sMenu)
+            cMain.MenuName = sMenu
+            cMain.ApplySettings(True, sMenu)
 
             ' The temporary folder and its contents are removed only after the settings are
             ' applied.
-            If System.IO.Directory.Exists(m_cMain.TempPath) Then _
-                IO.Directory.Delete(m_cMain.TempPath, True)
+            If System.IO.Directory.Exists(cMain.TempPath) Then _
+                IO.Directory.Delete(cMain.TempPath, True)
 
         End If
     End Sub
