@@ -162,14 +162,14 @@ Public Class clsImageData
     ''' </summary>
     Public Sub Remove(ByVal Index As Integer)
         Dim nCnt As Integer
-        Dim sResizedPNG As String
+        Dim sFilePath As String
 
-        sResizedPNG = CType(InnerList.Item(Index), clsImageSub).FilePath
+        sFilePath = CType(InnerList.Item(Index), clsImageSub).FilePath
         ' The file is deleted only while a ListView is attached, and only from the image folder: an
         ' image added beside a PNG of its name keeps pointing at the user's own file.
         If Not m_listImage Is Nothing Then
-            If File.Exists(sResizedPNG) And Path.GetDirectoryName(Path.GetFullPath(sResizedPNG)) = Path.GetFullPath(m_sImageFolder) Then
-                File.Delete(CType(InnerList.Item(Index), clsImageSub).FilePath)
+            If File.Exists(sFilePath) And Path.GetDirectoryName(Path.GetFullPath(sFilePath)) = Path.GetFullPath(m_sImageFolder) Then
+                File.Delete(sFilePath)
             End If
         End If
         InnerList.RemoveAt(Index)

@@ -202,11 +202,11 @@ Public Class frmMain
     Private Sub mnuImageLarge_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
         mnuImageLarge.Click, mnuThemeLarge.Click, mnuPanelLarge.Click
 
-        If CType(sender, MenuItem).Equals(mnuImageLarge) Then
+        If sender.Equals(mnuImageLarge) Then
             listImage.View = View.LargeIcon
-        ElseIf CType(sender, MenuItem).Equals(mnuThemeLarge) Then
+        ElseIf sender.Equals(mnuThemeLarge) Then
             listTheme.View = View.LargeIcon
-        ElseIf CType(sender, MenuItem).Equals(mnuPanelLarge) Then
+        ElseIf sender.Equals(mnuPanelLarge) Then
             listPanel.View = View.LargeIcon
         End If
 
@@ -215,11 +215,11 @@ Public Class frmMain
     Private Sub mnuImageSmall_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
         mnuImageSmall.Click, mnuThemeSmall.Click, mnuPanelSmall.Click
 
-        If CType(sender, MenuItem).Equals(mnuImageSmall) Then
+        If sender.Equals(mnuImageSmall) Then
             listImage.View = View.SmallIcon
-        ElseIf CType(sender, MenuItem).Equals(mnuThemeSmall) Then
+        ElseIf sender.Equals(mnuThemeSmall) Then
             listTheme.View = View.SmallIcon
-        ElseIf CType(sender, MenuItem).Equals(mnuPanelSmall) Then
+        ElseIf sender.Equals(mnuPanelSmall) Then
             listPanel.View = View.SmallIcon
         End If
 
@@ -228,11 +228,11 @@ Public Class frmMain
     Private Sub mnuImageList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
         mnuImageList.Click, mnuThemeList.Click, mnuPanelList.Click
 
-        If CType(sender, MenuItem).Equals(mnuImageList) Then
+        If sender.Equals(mnuImageList) Then
             listImage.View = View.List
-        ElseIf CType(sender, MenuItem).Equals(mnuThemeList) Then
+        ElseIf sender.Equals(mnuThemeList) Then
             listTheme.View = View.List
-        ElseIf CType(sender, MenuItem).Equals(mnuPanelList) Then
+        ElseIf sender.Equals(mnuPanelList) Then
             listPanel.View = View.List
         End If
 
@@ -250,7 +250,7 @@ Public Class frmMain
 
         frmSel.Mode = frmSelect.SelectType.Image
 
-        If CType(sender, MenuItem).Equals(mnuThemeSetPortImage) Then
+        If sender.Equals(mnuThemeSetPortImage) Then
             ' Theme list positions must match cThemeData indexes. An image's list position is its
             ' ImgIndex - 1, since thumbnail slot 0 is the default image.
             If cThemeData(listTheme.FocusedItem.Index).PortImage IsNot Nothing Then
@@ -265,7 +265,7 @@ Public Class frmMain
         frmSel.ShowDialog()
 
         If frmSel.ImageResult IsNot Nothing Then
-            If CType(sender, MenuItem).Equals(mnuThemeSetPortImage) Then
+            If sender.Equals(mnuThemeSetPortImage) Then
                 cThemeData(listTheme.FocusedItem.Index).PortImage = frmSel.ImageResult
                 listTheme.FocusedItem.ImageIndex = frmSel.ImageResult.ImgIndex
             Else
