@@ -209,13 +209,7 @@ Public Class clsMainProcess
     End Sub
 
     Public Sub CopyBackGrdXML()
-        Dim sSrcFolder As String
-        Dim sDestFolder As String
-
-        sSrcFolder = TempBackgroundPath
-        sDestFolder = TempLayoutPath
-
-        CopyDir(New System.IO.DirectoryInfo(sSrcFolder), sDestFolder)
+        CopyDir(New System.IO.DirectoryInfo(TempBackgroundPath), TempLayoutPath)
     End Sub
 
     ''' <summary>
@@ -285,7 +279,6 @@ Public Class clsMainProcess
 
     Public Sub CreateBackgroundXML()
         Dim sBackSetPath As String = MobileSensePath & "\Background"
-        Dim clsXML As New clsXML(m_cImageData, m_cThemeData, m_cPanelData, m_cOldPanelData, m_ctlProgress, m_ctlLabel)
 
         If Directory.Exists(sBackSetPath) Then
             Directory.Delete(sBackSetPath, True)
@@ -882,7 +875,7 @@ Public Class clsMainProcess
             ' no match fall back to MenuDefault.
             For lpCtr = 0 To m_cMenuData(sMenuName).MenuData.Count - 1
                 If clsPanel.File = m_cMenuData(sMenuName).MenuData.Item(lpCtr).FileName Then
-                    clsPanel.MenuSense = (m_cMenuData(sMenuName).MenuData.Item(lpCtr).MenuScript)
+                    clsPanel.MenuSense = m_cMenuData(sMenuName).MenuData.Item(lpCtr).MenuScript
                     bFound = True
                     Exit For
                 End If
@@ -905,9 +898,7 @@ Public Class clsMainProcess
         'Extract Theme Setting
         For Each clsPanel In m_cPanelData
             If Not clsPanel.Theme Is Nothing Then
-                If Not clsPanel.Theme Is Nothing Then
-                    clsTheme.Add(clsPanel.Theme)
-                End If
+                clsTheme.Add(clsPanel.Theme)
             End If
         Next
 
@@ -1154,18 +1145,12 @@ Public Class clsMainProcess
         cInvoke.ProgressMaxInvoke(iCount)
 
         Dim sMenuFolder As String, lpCtr As Integer = 0
-        Dim clsImage As clsImageData
-        Dim iTotal As Integer = 0
-
-        clsImage = New clsImageData
-
 
         'Fill Menu data
         For Each sMenuFolder In aMenuFolders
             ' Only subfolders holding data.xml are added as menus. Others are passed over.
             If File.Exists(sMenuFolder & "\data.xml") Then
                 m_cMenuData.Add(sMenuFolder & "\data.xml")
-                iTotal += 1
             End If
 
             cInvoke.ProgressValueInvoke(lpCtr)

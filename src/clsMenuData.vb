@@ -115,7 +115,6 @@ Public Class clsMenuData
     Dim xNodeList As XmlNodeList
     Dim xNode As XmlNode
     Dim CtrlThumb As New clsImageData
-    Dim exFile As FileInfo
     Dim strThumbFile As String
 
     xPath = "/Settings/Config/Set"
@@ -174,8 +173,7 @@ Public Class clsMenuData
     If Not (m_listMenu Is Nothing) Then
       m_listMenu.Items.Add(New ListViewItem(newItem.Name))
 
-      exFile = New FileInfo(FileName)
-      strThumbFile = exFile.DirectoryName + "\preview.png"
+      strThumbFile = fiFile.DirectoryName + "\preview.png"
 
       If File.Exists(strThumbFile) = True Then
         Try
@@ -239,16 +237,13 @@ Public Class clsMenuData
   ''' </summary>
   Default Public Property Items(ByVal Name As String) As clsMenuSub
     Get
-      Dim menuSub As clsMenuSub
-
       For Each item As clsMenuSub In Me.InnerList
         If item.Name.ToLower = Name.ToLower Then
-          menuSub = item
-          Exit For
+          Return item
         End If
       Next
 
-      Return menuSub
+      Return Nothing
     End Get
     Set(ByVal Value As clsMenuSub)
 

@@ -569,7 +569,7 @@ Public Class clsXML
 		
 		' The bound comes from sFile alone. A shorter sibling array throws
 		' IndexOutOfRangeException, and the extra tail of a longer one is never written.
-		For i = i To UBound(sFile)
+		For i = 0 To UBound(sFile)
 			Dim xmlPanelNode As XmlNode
 			Dim xmlPanelAttribute As XmlAttribute
 
@@ -862,15 +862,13 @@ Public Class clsXML
 	'DESCRIPTION : save panels into the xml node
 	'------------------------------------------------------------------------------
 	Private Sub SavePanelNode(Optional bSaveOriginal As Boolean = False)
-		Dim cPanel As clsPanelData
-		cPanel = m_cPanel
 		'initialize progress bar
 		Call cInvoke.LabelTextInvoke("Saving panel settings")
-		Call cInvoke.ProgressMaxInvoke(cPanel.Count)
+		Call cInvoke.ProgressMaxInvoke(m_cPanel.Count)
 		
 		Dim cPanelSub As clsPanelSub
 		Dim i As Integer = 0
-		For Each cPanelSub In cPanel
+		For Each cPanelSub In m_cPanel
 			Dim xmlPanelNode As XmlNode
 			Dim xmlPanelAttribute As XmlAttribute
 			

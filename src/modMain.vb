@@ -12,17 +12,13 @@ Module modMain
             Dim cPanelPort As clsPanelData
             Dim cTheme As clsThemeData
             Dim ofrmFloating As New frmFloating()
-            Dim lstStartup As ListView
             Dim nX As Integer, nY As Integer
-            Dim rPortrait As New RadioButton()
 
             cImage = New clsImageData()
             cTheme = New clsThemeData()
             cPanelPort = New clsPanelData()
             cMenuPort = New clsMenuData()
             cPanelLand = New clsPanelData()
-
-            lstStartup = New ListView
 
             Dim sMenu As String = ""
             Dim strMobileSensePath As String
@@ -102,8 +98,7 @@ Module modMain
 
             ' A missing InstallDir value gives Nothing, as a missing key does.
             Using rkey
-                Dim sPath As String = CStr(rkey.GetValue("InstallDir", Nothing))
-                Return sPath
+                Return CStr(rkey.GetValue("InstallDir", Nothing))
             End Using
 
         End If
@@ -118,8 +113,7 @@ Module modMain
         If Not rkey Is Nothing Then
 
             Using rkey
-                Dim sPath As String = CStr(rkey.GetValue("InstallDir", Nothing))
-                Return sPath
+                Return CStr(rkey.GetValue("InstallDir", Nothing))
             End Using
 
         End If

@@ -84,7 +84,7 @@ Public Class Process
     ' use, and the exit code is 0.
     Dim h As IntPtr = OpenProcess(PROCESS_TERMINATE, False, m_processId)
     If h <> IntPtr.Zero Then
-      Dim b As Boolean = TerminateProcess(h, 0)
+      TerminateProcess(h, 0)
       CloseHandle(h)
     End If
   End Sub
@@ -207,8 +207,7 @@ Public Class Process
     End Sub
 
     Private Shared Function GetString(ByVal aData() As Byte, ByVal Offset As Int32, ByVal Length As Int32) As String
-      Dim s As String = System.Text.Encoding.Unicode.GetString(aData, Offset, Length)
-      Return s
+      Return System.Text.Encoding.Unicode.GetString(aData, Offset, Length)
     End Function
 
     Private Shared Sub SetString(ByVal aData() As Byte, ByVal Offset As Int32, ByVal Value As String)
