@@ -24,6 +24,7 @@ Public Class clsThemeData
 
         InnerList.Add(Value)
         If Not Me.m_listTheme Is Nothing Then
+            ' The row's icon is the portrait image's ImgIndex; without a portrait image it is unset.
             Dim objItem As New ListViewItem(Value.Name, If(Value.PortImage Is Nothing, -1, Value.PortImage.ImgIndex))
             If m_listTheme.InvokeRequired Then
                 m_listTheme.Invoke(New clsInvoke.ApplyDelegate(AddressOf AddList), New Object() {objItem})
@@ -42,44 +43,15 @@ Public Class clsThemeData
                         ByVal cImageLand As clsImageSub)
         Dim clsThemeSub As New clsThemeSub
 
-        For Each clsTheme As clsThemeSub In InnerList
-            If clsTheme.Name = sName Then
-                Return Nothing
-            End If
-        Next
-
         clsThemeSub.Name = sName
         clsThemeSub.PortImage = cImagePort
         clsThemeSub.LandImage = cImageLand
-        InnerList.Add(clsThemeSub)
 
-        If Not Me.m_listTheme Is Nothing Then
-            If m_listTheme.InvokeRequired Then
-                m_listTheme.Invoke(New clsInvoke.ApplyDelegate(AddressOf AddList), _
-                                           New Object() {New ListViewItem(clsThemeSub.Name)})
-                ' The row's icon is the portrait image's ImgIndex. Without a portrait image, the
-                ' icon is left unset.
-                If Not cImagePort Is Nothing Then
-                    m_listTheme.Invoke(New clsInvoke.ApplyDelegate2(AddressOf ApplyImageIndex), _
-                                           New Object() {m_listTheme.Items.Count - 1, cImagePort.ImgIndex})
-                End If
-            Else
-                m_listTheme.Items.Add(New ListViewItem(clsThemeSub.Name))
-                If Not cImagePort Is Nothing Then
-                    m_listTheme.Items(m_listTheme.Items.Count - 1).ImageIndex = cImagePort.ImgIndex
-                End If
-            End If
-        End If
-
-        Return clsThemeSub
+        Return Add(clsThemeSub)
     End Function
 
     Private Sub AddList(ByVal objListItem As ListViewItem)
         m_listTheme.Items.Add(objListItem)
-    End Sub
-
-    Private Sub ApplyImageIndex(ByVal nIndex As Integer, ByVal nImgIndex As Integer)
-        m_listTheme.Items(nIndex).ImageIndex = nImgIndex
     End Sub
 
     ''' <summary>
